@@ -1061,23 +1061,23 @@ Friend Module AutoMarkers
                                     b_Result = o.NoTaskResources
 
                                 Case enumAutoMarkerKeyword.amk_Contains
-                                    If v_ConditionFields(2).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
-                                        b_Result = (o.TaskResources.IndexOf(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCultureIgnoreCase) >= 0)
+                                    If v_ConditionFields(3).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
+                                        b_Result = (o.TaskResources.IndexOf(v_ConditionFields(3).s_StringValue, StringComparison.CurrentCultureIgnoreCase) >= 0)
                                     End If
 
                                 Case enumAutoMarkerKeyword.amk_StartsWith
-                                    If v_ConditionFields(2).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
-                                        b_Result = o.TaskResources.StartsWith(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCultureIgnoreCase)
+                                    If v_ConditionFields(3).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
+                                        b_Result = o.TaskResources.StartsWith(v_ConditionFields(3).s_StringValue, StringComparison.CurrentCultureIgnoreCase)
                                     End If
 
                                 Case enumAutoMarkerKeyword.amk_EndsWith
-                                    If v_ConditionFields(2).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
-                                        b_Result = o.TaskResources.EndsWith(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCultureIgnoreCase)
+                                    If v_ConditionFields(3).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
+                                        b_Result = o.TaskResources.EndsWith(v_ConditionFields(3).s_StringValue, StringComparison.CurrentCultureIgnoreCase)
                                     End If
 
                                 Case enumAutoMarkerKeyword.amk_Is
-                                    If v_ConditionFields(2).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
-                                        b_Result = (o.TaskResources.ToUpper = v_ConditionFields(2).s_StringValue.ToUpper)
+                                    If v_ConditionFields(3).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
+                                        b_Result = (o.TaskResources.ToUpper = v_ConditionFields(3).s_StringValue.ToUpper)
                                     End If
 
                                 ' A blank or unrecognised field 2 tests that task resources

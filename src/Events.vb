@@ -407,7 +407,7 @@ Module Events
             Dim m_Document As Document
 
             For i = 1 To o_ExtDocQueue.Count
-                m_Document = o_ExtDocQueue(i)
+                m_Document = o_ExtDocQueue.Item(i)
 
                 'this external document event can be invalid against a partially loaded external document
                 'just exit (don't activate it) if this is false

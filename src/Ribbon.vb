@@ -387,10 +387,10 @@ Module Ribbon
                 If s_Caption.Length > 0 Then
                     ' The displayed caption keeps its placeholders expanded, while the undo
                     ' caption turns %cr% into a space and drops the shortcut.
-                    m_Command.Caption = f_MessagePlaceholders(s_Caption, False)
+                    m_Command.Caption = f_MessagePlaceholders(s_Caption, False, True)
                     m_Command.UndoCaption = f_UndoCaption(s_Caption)
                 End If
-                If s_Tip.Length > 0 Then m_Command.ToolTip = f_MessagePlaceholders(s_Tip, False)
+                If s_Tip.Length > 0 Then m_Command.ToolTip = f_MessagePlaceholders(s_Tip, False, True)
                 If s_Image.Length > 0 Then
                     p_SetCmdImage(m_Command, s_Image)
                 End If
@@ -493,7 +493,7 @@ Module Ribbon
     Friend Sub p_ConfigureCommand()
         If o_Options.License.HasUsableLicense Then
             Dim b_Configured As Boolean
-            b_Configured = o_Maps.Configure()
+            b_Configured = o_Maps.Configure(enumMapConfigurationMethod.mcm_ConfigurationDialogue)
             ' The hot list pane is refreshed only when Configure reports a change.
             If b_Configured Then o_HotListPane.UpdateControls()
         Else ' missing or expired license

@@ -709,7 +709,7 @@ End Property
 Friend Function Dump(ByVal s_Caption As String) As String
         Dim s_Result As String
 
-        s_Result = Format("clsCalendar() %1%", s_Caption)
+        s_Result = Commons.f_Format("clsCalendar() %1%", s_Caption)
         s_Result = s_Result & _
             Commons.f_Format("%n%MonthsInQuarter = %1%", N_MonthsInQuarter.ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
         s_Result = s_Result & _

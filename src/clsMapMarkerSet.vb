@@ -1405,7 +1405,7 @@ Friend Class clsMapMarkerSet
                             If Not o_Local.Item(i_Group).IsEmpty Then
                                 i_Index = o_Local.Item(i_Group).Item(0)
                                 If i_Index <> -9999 Then
-                                    o_Marker = o__Groups(i_Group).Item(i_Index)
+                                    o_Marker = o__Groups(i_Group).Marker(i_Index)
                                     If f_CanShowTopic(i_Group, i_Index, o_Topic, o_SigList) Then
                                         ' Auto markers get two ContainsMarker checks with
                                         ' different flags and manual markers get one. The
@@ -1413,15 +1413,15 @@ Friend Class clsMapMarkerSet
                                         ' both branches in step.
                                         If o_Marker.AutoMarkerType <> clsMarker.enumAutoMarkerType.amt_None Then
                                             ' Auto calculated markers are shown when there is an active instance
-                                            If o_SigList.ContainsMarker(o_Marker.Item(True), True, True) Then
+                                            If o_SigList.ContainsMarker(o_Marker.Signature(True), True, True) Then
                                                 o_HotList.Add(i_Group, i_Index, o_Topic.Topic)
                                             Else
-                                                If Not o_SigList.ContainsMarker(o_Marker.Item(True), True, False) Then
+                                                If Not o_SigList.ContainsMarker(o_Marker.Signature(True), True, False) Then
                                                     o_HotList.Add(i_Group, i_Index, o_Topic.Topic)
                                                 End If
                                             End If
                                         Else
-                                            If Not o_SigList.ContainsMarker(o_Marker.Item(True), False, True) Then
+                                            If Not o_SigList.ContainsMarker(o_Marker.Signature(True), False, True) Then
                                                 o_HotList.Add(i_Group, i_Index, o_Topic.Topic)
                                             End If
                                         End If
@@ -1434,19 +1434,19 @@ Friend Class clsMapMarkerSet
                         For i_IndexCounter = 0 To o_Local.Item(i_Group).Count - 1
                             i_Index = o_Local.Item(i_Group).Item(i_IndexCounter)
                             If i_Index <> -9999 Then
-                                o_Marker = o__Groups(i_Group).Item(i_Index)
+                                o_Marker = o__Groups(i_Group).Marker(i_Index)
                                 If f_CanShowTopic(i_Group, i_Index, o_Topic, o_SigList) Then
                                     If o_Marker.AutoMarkerType <> clsMarker.enumAutoMarkerType.amt_None Then
                                         ' Auto calculated markers are shown when there is an active instance
-                                        If o_SigList.ContainsMarker(o_Marker.Item(True), True, True) Then
+                                        If o_SigList.ContainsMarker(o_Marker.Signature(True), True, True) Then
                                             o_HotList.Add(i_Group, i_Index, o_Topic.Topic)
                                         Else
-                                            If Not o_SigList.ContainsMarker(o_Marker.Item(True), True, False) Then
+                                            If Not o_SigList.ContainsMarker(o_Marker.Signature(True), True, False) Then
                                                 o_HotList.Add(i_Group, i_Index, o_Topic.Topic)
                                             End If
                                         End If
                                     Else
-                                        If Not o_SigList.ContainsMarker(o__Groups(i_Group).Item(i_Index).Item(True), False, True) Then
+                                        If Not o_SigList.ContainsMarker(o__Groups(i_Group).Marker(i_Index).Signature(True), False, True) Then
                                             o_HotList.Add(i_Group, i_Index, o_Topic.Topic)
                                         End If
                                     End If
@@ -1488,7 +1488,7 @@ Friend Class clsMapMarkerSet
             If o_Topic.IsCompleteTask AndAlso o__Map.HideCompletedTasks AndAlso o_Marker.IsHideable Then
                 f_CanShowTopic = False
                 ' For explicit topics show the task complete marker
-                If (o__Map.ManagedMarkerSet.TaskCompleteMarker IsNot Nothing) AndAlso o_Siglist.ContainsMarker(o__Map.ManagedMarkerSet.TaskCompleteMarker.Item(True), False, True) Then
+                If (o__Map.ManagedMarkerSet.TaskCompleteMarker IsNot Nothing) AndAlso o_Siglist.ContainsMarker(o__Map.ManagedMarkerSet.TaskCompleteMarker.Signature(True), False, True) Then
                     f_CanShowTopic = True
                 End If
             End If
@@ -1513,10 +1513,10 @@ Friend Class clsMapMarkerSet
                 For m_Group = 0 To i__Groups - 1
                     For m_Type = 0 To o__Groups(m_Group).Count - 1
                         If Not (o_Type = m_Type) And Not (o_Group = m_Group) Then
-                            If o__Groups(o_Group).Item(o_Type).Item(True) = o__Groups(m_Group).Item(m_Type).Item(True) Then
+                            If o__Groups(o_Group).Marker(o_Type).Signature(True) = o__Groups(m_Group).Marker(m_Type).Signature(True) Then
                                 b_Bad = True
                                 s_Result &= f_Format("%n%Duplicate marker signature %1% at G%2%/M%3% and G%4%/M%5%", _
-                                                     f_Quote(o__Groups(o_Group).Item(o_Type).Item(True), ""), _
+                                                     f_Quote(o__Groups(o_Group).Marker(o_Type).Signature(True), ""), _
                                                      o_Group.ToString(), o_Type.ToString(), m_Group.ToString(), m_Type.ToString(), _
                                                      "%6%", "%7%", "%8%", "%9%")
                             End If

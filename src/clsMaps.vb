@@ -88,7 +88,7 @@ Friend Class clsMaps
 
         Dim I As Integer
 
-        If m_Document Is o__ActiveMap Then
+        If (o__ActiveMap IsNot Nothing) AndAlso (m_Document Is o__ActiveMap.Document) Then
             ActiveMap = Nothing
         End If
 

@@ -70,6 +70,8 @@ Friend Class clsOptions
         'Defcon options
         b__DefconRollupCT = f_ReadBooleanOption(T_DefconRollupCT, Utilities.B_DefRollupCT, "")
         b__DefconIncludeFiltered = f_ReadBooleanOption(T_DefconIncludeFiltered, Utilities.B_DefIncludeFiltered, "")
+        b__DefconIncludeOrphans = f_ReadBooleanOption(T_DefconIncludeOrphans, Utilities.B_DefIncludeOrphans, "")
+        b__DefconIgnoreLegends = f_ReadBooleanOption(T_DefconIgnoreLegends, Utilities.B_DefIgnoreLegends, "")
 
         'Configure MindManager options pane
         'create the Options Pane object

@@ -225,7 +225,7 @@ Friend Class clsTopicWrapper
 						i_Pos = s_Clean.IndexOf(s_StripText, StringComparison.CurrentCultureIgnoreCase)
 						If i_Pos >= 0 Then
 							Dim b_EventsState As Boolean
-							s_Clean = s_Clean.Substring(0, i_Pos) & s_Raw.Substring(i_Pos + s_StripText.Length).TrimStart
+							s_Clean = s_Clean.Substring(0, i_Pos) & s_Clean.Substring(i_Pos + s_StripText.Length).TrimStart
 							s_Raw = s_Clean
 							Events.p_SuspendTopicEvents(b_EventsState)
 							m__Topic.Text = s_Raw
@@ -257,7 +257,7 @@ Friend Class clsTopicWrapper
 					If b_Clean Then
 						If s_Clean.EndsWith(s_StripText, StringComparison.CurrentCultureIgnoreCase) Then
 							Dim b_EventsState As Boolean
-							s_Clean = s_Clean.Substring(0, s_Raw.Length - s_StripText.Length).TrimEnd
+							s_Clean = s_Clean.Substring(0, s_Clean.Length - s_StripText.Length).TrimEnd
 							s_Raw = s_Clean
 							Events.p_SuspendTopicEvents(b_EventsState)
 							m__Topic.Text = s_Raw

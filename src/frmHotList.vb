@@ -534,7 +534,7 @@ Friend Class frmHotList
 
         Catch ex As Exception
             ' Error accessing Win Treeview
-            p_HandleError("While dumping TreeView control", , ex)
+            p_HandleError("While dumping TreeView control", "", ex)
         End Try
 
         ' On an error the dump built so far is still returned after the error has been handled.

@@ -83,7 +83,7 @@ Public Class frmSplash
 
     ' The key entry row is hidden only for a non-expiring key. Every other status lets the user
     ' type a key.
-    mb_EnterVisible = Not (Utilities.o_Options.License.LicenseKeyStatus = clsLicense.enumLicenseKeyStatus.lks_NonExpiring)
+    mb_EnterVisible = Not (Utilities.o_Options.License.LicenseStatus = clsLicense.enumLicenseKeyStatus.lks_NonExpiring)
 
     With Me
 
