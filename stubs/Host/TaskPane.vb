@@ -1,0 +1,86 @@
+' Stand-in for the host application, not the real host: task panes that show the add-in's windows.
+' A pane holds a window handle; the host window finds the control with Control.FromHandle and docks it.
+
+Namespace Mindjet.MindManager.Interop
+
+    Public Class TaskPanes_
+        Implements IEnumerable(Of TaskPane)
+
+        Private ReadOnly m__Items As New List(Of TaskPane)()
+
+        ''' <summary>Adds a pane and makes it the active (visible) one.</summary>
+        Public Function Add(i_HWnd As Integer, s_IconPath As String, s_Caption As String, s_TabCaption As String) As TaskPane
+            Dim m_Pane As New TaskPane(Me, i_HWnd, s_IconPath, s_Caption, s_TabCaption)
+            m__Items.Add(m_Pane)
+            m_Pane.Activate()
+            Return m_Pane
+        End Function
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return m__Items.Count
+            End Get
+        End Property
+
+        ''' <summary>1-based.</summary>
+        Default Public ReadOnly Property Item(i_Index As Integer) As TaskPane
+            Get
+                Return m__Items(i_Index - 1)
+            End Get
+        End Property
+
+        Friend Sub Remove(m_Pane As TaskPane)
+            m__Items.Remove(m_Pane)
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator(Of TaskPane) Implements IEnumerable(Of TaskPane).GetEnumerator
+            Return m__Items.ToList().GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+
+    End Class
+
+    Public Class TaskPane
+
+        Private ReadOnly m__Parent As TaskPanes_
+        Private ReadOnly s__IconPath As String
+
+        Friend Sub New(m_Parent As TaskPanes_, i_HWnd As Integer, s_IconPath As String, s_Caption As String, s_TabCaption As String)
+            m__Parent = m_Parent
+            hWnd = i_HWnd
+            s__IconPath = s_IconPath
+            Caption = s_Caption
+            TabCaption = s_TabCaption
+        End Sub
+
+        ''' <summary>The window shown in the pane.</summary>
+        Public Property hWnd As Integer
+        Public Property Caption As String
+        Public Property TabCaption As String
+
+        Public ReadOnly Property IconPath As String
+            Get
+                Return s__IconPath
+            End Get
+        End Property
+
+        ''' <summary>True for the pane on show; the host window sets it when the user picks a pane.</summary>
+        Public Property Visible As Boolean
+
+        ''' <summary>Shows this pane and hides the others (one pane is on show at a time).</summary>
+        Public Sub Activate()
+            For Each m_Pane As TaskPane In m__Parent
+                m_Pane.Visible = m_Pane Is Me
+            Next
+        End Sub
+
+        Public Sub Delete()
+            m__Parent.Remove(Me)
+        End Sub
+
+    End Class
+
+End Namespace
