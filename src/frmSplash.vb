@@ -69,7 +69,7 @@ Public Class frmSplash
 	''' Lays out every control top to bottom. m_Top is the running offset, with a 10 pixel gap after
 	''' each item, and the form is sized to fit at the end.
 	''' </summary>
-	Private Sub p_Resize()
+	Protected Overridable Sub p_Resize()
 		Const m_Margin As Integer = 10
 
 		Dim m_Top As Integer = 0

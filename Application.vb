@@ -1,0 +1,4 @@
+Namespace Mindjet.MindManager.Interop
+Partial Public Class Application
+End Class
+End Namespace
