@@ -228,7 +228,7 @@ Public Class HostWindow
         With m_Topic.Task
             If .Priority <> MM.MmTaskPriority.mmTaskPriorityNone Then s_Text &= " [" & .Priority.ToString().Replace("mmTaskPriority", "P") & "]"
             If .Complete >= 0 Then s_Text &= " [" & .Complete & "%]"
-            If .StartDate <> Nothing OrElse .DueDate <> Nothing Then s_Text &= " [" & f_Date(.StartDate) & ".." & f_Date(.DueDate) & "]"
+            If f_HasDate(.StartDate) OrElse f_HasDate(.DueDate) Then s_Text &= " [" & f_Date(.StartDate) & ".." & f_Date(.DueDate) & "]"
             If .Resources <> "" Then s_Text &= " {" & .Resources & "}"
             If .Categories <> "" Then s_Text &= " #" & .Categories
         End With
@@ -246,8 +246,15 @@ Public Class HostWindow
         Return s_Text
     End Function
 
+    ''' <summary>The host's "no date" is 1899-12-30.</summary>
+    Private Shared ReadOnly d_NoDate As New Date(1899, 12, 30)
+
+    Private Shared Function f_HasDate(d_Date As Date) As Boolean
+        Return d_Date > d_NoDate
+    End Function
+
     Private Shared Function f_Date(d_Date As Date) As String
-        Return If(d_Date = Nothing, "", d_Date.ToString("yyyy-MM-dd"))
+        Return If(f_HasDate(d_Date), d_Date.ToString("yyyy-MM-dd"), "")
     End Function
 
     Private Shared Function f_OneLine(s_Text As String) As String
@@ -262,9 +269,9 @@ Public Class HostWindow
             Case MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority : Return "P"
             Case MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage : Return "C"
             Case MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon, MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeSingleIcon : Return "I"
-            Case MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel, MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker : Return "L"
+            Case MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeTag, MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker : Return "L"
             Case MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeResource : Return "R"
-            Case MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeTag : Return "G"
+            Case MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel : Return "G"
             Case MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor : Return "F"
             Case MM.MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor : Return "T"
         End Select
@@ -389,13 +396,15 @@ Public Class HostWindow
     Private Sub p_Dates()
         Dim m_Task = f_Topic()?.Task
         If m_Task Is Nothing Then Return
-        Dim o_Start As New DateTimePicker() With {.ShowCheckBox = True, .Checked = m_Task.StartDate <> Nothing, .Format = DateTimePickerFormat.Short}
-        Dim o_Due As New DateTimePicker() With {.ShowCheckBox = True, .Checked = m_Task.DueDate <> Nothing, .Format = DateTimePickerFormat.Short}
-        If m_Task.StartDate <> Nothing Then o_Start.Value = m_Task.StartDate
-        If m_Task.DueDate <> Nothing Then o_Due.Value = m_Task.DueDate
+        Dim o_Start As New DateTimePicker() With {.ShowCheckBox = True, .Format = DateTimePickerFormat.Short}
+        Dim o_Due As New DateTimePicker() With {.ShowCheckBox = True, .Format = DateTimePickerFormat.Short}
+        If f_HasDate(m_Task.StartDate) Then o_Start.Value = m_Task.StartDate
+        If f_HasDate(m_Task.DueDate) Then o_Due.Value = m_Task.DueDate
+        o_Start.Checked = f_HasDate(m_Task.StartDate)
+        o_Due.Checked = f_HasDate(m_Task.DueDate)
         If Not f_Ask("Task dates", New Label() With {.Text = "Start"}, o_Start, New Label() With {.Text = "Due"}, o_Due) Then Return
-        m_Task.StartDate = If(o_Start.Checked, o_Start.Value.Date, Nothing)
-        m_Task.DueDate = If(o_Due.Checked, o_Due.Value.Date, Nothing)
+        m_Task.StartDate = If(o_Start.Checked, o_Start.Value.Date, d_NoDate)
+        m_Task.DueDate = If(o_Due.Checked, o_Due.Value.Date, d_NoDate)
     End Sub
 
     ''' <summary>A small OK/Cancel dialog with the given controls stacked.</summary>
