@@ -467,6 +467,8 @@ Public Class HostWindow
                                        m_Panes.ForEach(Sub(o) o.RaiseSubmit())
                                        o_Dialog.DialogResult = DialogResult.OK
                                    End Sub
+            ' Mono disables every other form while a dialog is modal, the docked pages too.
+            AddHandler o_Dialog.Shown, Sub() o_Tabs.TabPages.Cast(Of TabPage)().SelectMany(Function(o) o.Controls.Cast(Of Control)()).ToList().ForEach(Sub(o) o.Enabled = True)
             o_Dialog.ShowDialog(Me)
             ' The add-in keeps its windows: take them out before the dialog goes.
             For Each o_Page As TabPage In o_Tabs.TabPages
