@@ -1577,7 +1577,7 @@ Friend Module Utilities
         'Return true if the document is a 'good' native Doc, else fail
         Dim b_Return As Boolean = False
         ' Only native maps and templates qualify, and m_Document must not be Nothing.
-        If m_Document.Type = Mindjet.MindManager.Interop.MmDocumentType.mmDocTypeNative Or m_Document.Type = Mindjet.MindManager.Interop.MmDocumentType.mmDocTypeTemplate Then
+        If m_Document.Type = Mindjet.MindManager.Interop.MmDocumentType.mmDocTypeMap Or m_Document.Type = Mindjet.MindManager.Interop.MmDocumentType.mmDocTypeTemplate Then
             If m_Document.IsValid Then b_Return = True
         End If
         Return b_Return

@@ -130,7 +130,7 @@ Friend Class clsMap
 
     ' Only map and blank-map documents are valid. For any other type, the baseline conversion,
     ' mode restore and all Notify handlers do nothing.
-    b__IsValidMap = ((m__Document.Type = MmDocumentType.mmDocTypeMap) Or (m__Document.Type = MmDocumentType.mmDocTypeBlankMap))
+    b__IsValidMap = ((m__Document.Type = MmDocumentType.mmDocTypeMap) Or (m__Document.Type = MmDocumentType.mmDocTypeTemplate))
 
 
     Me.o__ManagedMarkerSet = New clsMapMarkerSet(Me)
@@ -836,7 +836,7 @@ Friend Class clsMap
     ' the Exit For below.
     For i_GroupIndex = 0 To (Me.o__ManagedMarkerSet.Count - 1)
       e_MarkerGroupType = Me.o__ManagedMarkerSet(i_GroupIndex).Type
-      If e_MarkerGroupType = MmMapMarkerGroupType.mmMapMarkerGroupTypeBehavioural Then
+      If e_MarkerGroupType = MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker Then
 
         e_Behaviour = Me.o__ManagedMarkerSet(i_GroupIndex).Behaviour
         If e_Behaviour = enumManagedBehaviour.mgb_Averaging Or _
@@ -1147,7 +1147,7 @@ Friend Class clsMap
     For Each o_Object In m__Document.Selection
 
       Select Case o_Object.Type
-        Case MmDocumentObjectType.mmDocObjectTopic ' Watch out for the central topic
+        Case MmDocumentObjectType.mmDocumentObjectTopic ' Watch out for the central topic
 
           ' The central topic has no parent topic and is skipped by the Nothing check below.
           Dim o_Child As Topic = o_Object
@@ -1164,14 +1164,14 @@ Friend Class clsMap
 
           o_Child = Nothing
 
-        Case MmDocumentObjectType.mmDocObjectBoundary
+        Case MmDocumentObjectType.mmDocumentObjectBoundary
 
           ' N.B. Boundary cannot be a CentralTopic
           o_Boundary = CType(o_Object, Boundary)
           o__ParentPool.Add(o_Object, Nothing, o_Boundary.Topic, Nothing)
           o_Boundary = Nothing
 
-        Case MmDocumentObjectType.mmDocObjectRelationship
+        Case MmDocumentObjectType.mmDocumentObjectRelationship
 
           o_Relationship = o_Object
 
@@ -1180,10 +1180,10 @@ Friend Class clsMap
           o_TopicB = Nothing
           ' Only endpoints that are topics are kept. A relationship with no topic endpoint is not
           ' recorded at all.
-          If f_ObjectToDocumentObject(o_Relationship.ConnectedObject1).Type = MmDocumentObjectType.mmDocObjectTopic Then
+          If f_ObjectToDocumentObject(o_Relationship.ConnectedObject1).Type = MmDocumentObjectType.mmDocumentObjectTopic Then
             o_Topic = o_Relationship.ConnectedObject1
           End If
-          If f_ObjectToDocumentObject(o_Relationship.ConnectedObject2).Type = MmDocumentObjectType.mmDocObjectTopic Then
+          If f_ObjectToDocumentObject(o_Relationship.ConnectedObject2).Type = MmDocumentObjectType.mmDocumentObjectTopic Then
             o_TopicB = o_Relationship.ConnectedObject2
           End If
 
@@ -1219,7 +1219,7 @@ Friend Class clsMap
 
       Select Case m_DocumentObject.Type
 
-        Case MmDocumentObjectType.mmDocObjectBoundary
+        Case MmDocumentObjectType.mmDocumentObjectBoundary
 
           ' Check which branch of the TopicPool has been invalidated.
           ' -- Add, Delete: Core Topic      A                            tce_Change
@@ -1248,7 +1248,7 @@ Friend Class clsMap
             o_Topic = Nothing
           End If
 
-        Case MmDocumentObjectType.mmDocObjectRelationship
+        Case MmDocumentObjectType.mmDocumentObjectRelationship
 
           o_Topic = Nothing
           o_TopicB = Nothing
@@ -1258,10 +1258,10 @@ Friend Class clsMap
 
               o_Relationship = m_DocumentObject
               ' N.B. Relationship cannot be a Central Topic
-              If f_ObjectToDocumentObject(o_Relationship.ConnectedObject1).Type = MmDocumentObjectType.mmDocObjectTopic Then
+              If f_ObjectToDocumentObject(o_Relationship.ConnectedObject1).Type = MmDocumentObjectType.mmDocumentObjectTopic Then
                 o_Topic = o_Relationship.ConnectedObject1
               End If
-              If f_ObjectToDocumentObject(o_Relationship.ConnectedObject2).Type = MmDocumentObjectType.mmDocObjectTopic Then
+              If f_ObjectToDocumentObject(o_Relationship.ConnectedObject2).Type = MmDocumentObjectType.mmDocumentObjectTopic Then
                 o_TopicB = o_Relationship.ConnectedObject2
               End If
               o_Relationship = Nothing
@@ -1759,7 +1759,7 @@ Friend Class clsMap
     b_OneSelected = False
     b_ToggleIsOn = True   ' Default to selected again if != 1 topics in selection.
     For i = 1 To Me.m__Document.Selection.Count
-      If Me.m__Document.Selection.Item(i).Type = MmDocumentObjectType.mmDocObjectTopic Then
+      If Me.m__Document.Selection.Item(i).Type = MmDocumentObjectType.mmDocumentObjectTopic Then
         ' This first pass only checks whether every selected topic agrees on having the marker.
         o_TopicWrap = New clsTopicWrapper(Me.m__Document.Selection.Item(i), Me.b__HideCompletedTasks)
 
@@ -1784,7 +1784,7 @@ Friend Class clsMap
     Next
 
     For i = 1 To Me.m__Document.Selection.Count
-      If Me.m__Document.Selection.Item(i).Type = MmDocumentObjectType.mmDocObjectTopic Then
+      If Me.m__Document.Selection.Item(i).Type = MmDocumentObjectType.mmDocumentObjectTopic Then
         o_TopicWrap = New clsTopicWrapper(Me.m__Document.Selection.Item(i), Me.b__HideCompletedTasks)
 
         ' Now make the desired pictorial selection
@@ -2120,10 +2120,10 @@ Friend Class clsMap
 
       ' Character and colour groups derive a per-marker image from the base icon.
       Select Case Me.o__ManagedMarkerSet(i_GroupIndex).Type
-        Case MmMapMarkerGroupType.mmMapMarkerGroupTypeCharacter, MmMapMarkerGroupType.mmMapMarkerGroupTypeColor
+        Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor, MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor
 
           ' If the Marker/Markergroup offers the option to modify the image in place, i.e.
-          ' recolour (MmMapMarkerGroupType.mmMapMarkerGroupTypeColor)
+          ' recolour (MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor)
           Dim o_BitmapNew As Bitmap
           o_BitmapNew = New Bitmap(CType(Me.o__TreeView.ImageList.Images.Item(s_IconPath).Clone, Image))
 

@@ -548,7 +548,7 @@ Friend Class clsMapMarkerSet
                     If Not b_ManagedOnly Or (b_ManagedOnly And e_Behaviour <> enumManagedBehaviour.mgb_Unmanaged) Then
 
                         Select Case e_GroupType
-                            Case MmMapMarkerGroupType.mmPriority
+                            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority
                                 ' Load the predefined markers
                                 o_MarkerGroup = Me.Add(m_MarkerGroup, e_GroupType, b_MutuallyExclusive, e_Behaviour)
                                 If b_LoadGroups Then
@@ -567,7 +567,7 @@ Friend Class clsMapMarkerSet
                                         o_MarkerGroup.AddMarker(m_Marker, "", -9999)
                                     Next
                                 End If
-                            Case MmMapMarkerGroupType.mmPercentage
+                            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage
                                 ' Load the predefined markers
                                 o_MarkerGroup = Me.Add(m_MarkerGroup, e_GroupType, b_MutuallyExclusive, e_Behaviour)
                                 If b_LoadGroups Then
@@ -586,7 +586,7 @@ Friend Class clsMapMarkerSet
                                         o_MarkerGroup.AddMarker(m_Marker, "", -9999)
                                     Next
                                 End If
-                            Case MmMapMarkerGroupType.mmCheckbox, MmMapMarkerGroupType.mmProgress
+                            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor, MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor
                                 ' Load the markers
                                 o_MarkerGroup = Me.Add(m_MarkerGroup, e_GroupType, b_MutuallyExclusive, e_Behaviour)
                                 If b_LoadGroups Then

@@ -100,7 +100,7 @@ Friend Class clsMarker
         Select Case e__Type
             ' Percent-complete markers are never hideable, and neither are auto-markers whose
             ' keywords are task then complete.
-            Case MmMapMarkerGroupType.mmMapMarkerGroupComplete '2009/01/28
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage '2009/01/28
                 b__IsHideable = False
             Case Else
                 ' Indexes 0 and 1 are read for every non-Complete group, so the array set by
@@ -120,16 +120,16 @@ Friend Class clsMarker
         End Select
 
         Select Case e__Type
-            Case MmMapMarkerGroupType.mmMapMarkerGroupPriority, _
-                MmMapMarkerGroupType.mmMapMarkerGroupComplete
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority, _
+                MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage
                 ' Priority and percent-complete signatures come from the index alone, so
                 ' reordering the indices changes every stored signature of these groups.
                 s__Signature = s__Signature & f_SignWithInteger(i__Index)
                 Select Case e__Type
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupPriority
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority
                         p_SetImage(enumMarkerImageType.mit_MyResources, _
                                         f_IndexToPriorityName(i__Index))
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupComplete
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage
                         p_SetImage(enumMarkerImageType.mit_MyResources, _
                                         f_IndexToPercentCompleteName(i__Index))
                         ' Only the marker whose percentage value is 100 becomes the set's
@@ -139,23 +139,23 @@ Friend Class clsMarker
                             o__MarkerGroup.MapMarkerSet.TaskCompleteMarker = Me
                         End If
                 End Select
-            Case MmMapMarkerGroupType.mmMapMarkerGroupLabelText, _
-                MmMapMarkerGroupType.mmMapMarkerGroupLabel, _
-                MmMapMarkerGroupType.mmMapMarkerGroupCategory, _
-                MmMapMarkerGroupType.mmMapMarkerGroupResource
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker, _
+                MmMapMarkerGroupType.mmMapMarkerGroupTypeTag, _
+                MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel, _
+                MmMapMarkerGroupType.mmMapMarkerGroupTypeResource
                 s__Label = s__FullName
                 s__Signature = s__Signature & f_SignWithString(s__Label)
                 Select Case e__Type
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupResource
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeResource
                         p_SetImage(enumMarkerImageType.mit_MyResources, "resource_16")
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupLabelText, _
-                        MmMapMarkerGroupType.mmMapMarkerGroupLabel '2012/03/06 added LabelText.
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker, _
+                        MmMapMarkerGroupType.mmMapMarkerGroupTypeTag '2012/03/06 added LabelText.
                         p_SetImage(enumMarkerImageType.mit_MyResources, "label_16")
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupCategory
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel
                         p_SetImage(enumMarkerImageType.mit_MyResources, "label_16")
                 End Select
-            Case MmMapMarkerGroupType.mmMapMarkerGroupIconStock, _
-                MmMapMarkerGroupType.mmMapMarkerGroupIconCustom
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon, _
+                MmMapMarkerGroupType.mmMapMarkerGroupTypeSingleIcon
                 ' Without a MapMarker the icon type stays stock and the stock icon stays
                 ' mmIconNone.
                 If Not m_Marker Is Nothing Then
@@ -185,8 +185,8 @@ Friend Class clsMarker
                             s__Signature = s__Signature & f_SignWithString(o__CustomIcon.CleanSig)
                         End If
                 End Select
-            Case MmMapMarkerGroupType.mmMapMarkerGroupFillColor, _
-                MmMapMarkerGroupType.mmMapMarkerGroupTextColor
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor, _
+                MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor
                 ' With no MapMarker and no colour (-9999 is the "not given" value) the marker
                 ' becomes the catch-all. It matches any explicit colour, is never written or
                 ' removed, is never signed, and never matches a signature.
@@ -203,9 +203,9 @@ Friend Class clsMarker
                 ' HasSignatureOf will never match.
                 s__Signature = s__Signature & f_SignWithString(f_SignWithInteger(i__ARGBValue))
                 Select Case e__Type
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupFillColor
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor
                         p_SetImage(enumMarkerImageType.mit_MyResources, "fillcolor_16")
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupTextColor
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor
                         p_SetImage(enumMarkerImageType.mit_MyResources, "fontcolor_16")
                 End Select
         End Select
@@ -307,7 +307,7 @@ Friend Class clsMarker
             Try
                 Select Case e__Type
 
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupPriority
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority
                         ' Legend topics never report priority, complete, resource, label,
                         ' category, stock-icon or colour markers.
                         If b_IsLegend Then Exit Select
@@ -316,7 +316,7 @@ Friend Class clsMarker
                                 GetPhysicalMarker = i__Index
                             End If
                         End If
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupComplete '2009/01/28
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage '2009/01/28
                         If b_IsLegend Then Exit Select
                         If .HasPercentComplete Then
                             If f_PercentCompleteValueToIndex(.PercentComplete) = i__Index Then
@@ -324,7 +324,7 @@ Friend Class clsMarker
                             End If
                         End If
 
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupResource '2009/10/30
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeResource '2009/10/30
                         If b_IsLegend Then Exit Select
                         ' Resources and categories are matched by f_ResourceContains against the
                         ' label, not by exact string equality of the whole field.
@@ -332,21 +332,21 @@ Friend Class clsMarker
                             GetPhysicalMarker = i__Index
                         End If
 
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupLabel, MmMapMarkerGroupType.mmMapMarkerGroupLabelText '2012/03/06 added LabelText.
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTag, MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker '2012/03/06 added LabelText.
                         If b_IsLegend Then Exit Select
                         If .TextLabels.ContainsTextLabel(s__Label) Then
                             GetPhysicalMarker = i__Index
                         End If
 
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupCategory '2009/10/08
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel '2009/10/08
                         'NOTE: The categories group is not truly mutually-exclusive at present.
                         If b_IsLegend Then Exit Select
                         If f_ResourceContains(.Categories, s__Label) Then  '2010/03/19
                             GetPhysicalMarker = i__Index
                         End If
 
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupIconStock, _
-                            MmMapMarkerGroupType.mmMapMarkerGroupIconCustom
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon, _
+                            MmMapMarkerGroupType.mmMapMarkerGroupTypeSingleIcon
                         Select Case e__IconType
 
                             Case MmIconType.mmIconTypeStock
@@ -372,7 +372,7 @@ Friend Class clsMarker
                                 End If
                         End Select
 
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupFillColor
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor
                         If b_IsLegend Then Exit Select
                         If .HasFillColor Then
                             If b__IsCatchall Then
@@ -381,7 +381,7 @@ Friend Class clsMarker
                                 GetPhysicalMarker = i__Index
                             End If
                         End If
-                    Case MmMapMarkerGroupType.mmMapMarkerGroupTextColor
+                    Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor
                         If b_IsLegend Then Exit Select
                         If .HasTextColor Then
                             If b__IsCatchall Then
@@ -430,22 +430,22 @@ Friend Class clsMarker
         Try
             Select Case e__Type
 
-                Case MmMapMarkerGroupType.mmMapMarkerGroupPriority
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority
                     f_WriteTaskPriority(o_Topic.Topic.Task, f_IndexToPriorityEnum(i__Index))
-                Case MmMapMarkerGroupType.mmMapMarkerGroupComplete '2009/01/28
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage '2009/01/28
                     f_WriteTaskComplete(o_Topic.Topic.Task, f_IndexToPercentCompleteValue(i__Index))
-                Case MmMapMarkerGroupType.mmMapMarkerGroupResource '2009/10/30
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeResource '2009/10/30
                     ' The label is added to the existing resource list and the list is reformatted
                     ' before it is written back.
                     f_WriteTaskResources(o_Topic.Topic.Task, _
                                 f_ResourceReformat(f_ResourceAdd(o_Topic.Topic.Task.Resources, s__Label)))
-                Case MmMapMarkerGroupType.mmMapMarkerGroupLabel, MmMapMarkerGroupType.mmMapMarkerGroupLabelText '2012/03/06 added LabelText.
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTag, MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker '2012/03/06 added LabelText.
                     o_Topic.Topic.TextLabels.AddTextLabel(s__Label, True)
-                Case MmMapMarkerGroupType.mmMapMarkerGroupCategory '2009/10/08
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel '2009/10/08
                     o_Topic.Topic.Task.Categories = _
                                     f_ResourceReformat(f_ResourceAdd(o_Topic.Topic.Task.Categories, s__Label))
-                Case MmMapMarkerGroupType.mmMapMarkerGroupIconStock, _
-                    MmMapMarkerGroupType.mmMapMarkerGroupIconCustom
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon, _
+                    MmMapMarkerGroupType.mmMapMarkerGroupTypeSingleIcon
 
                     Select Case e__IconType
 
@@ -458,9 +458,9 @@ Friend Class clsMarker
                                 o_Topic(False).AddCustomIcon(o__CustomIcon.Path, True)
                             End If
                     End Select
-                Case MmMapMarkerGroupType.mmMapMarkerGroupFillColor
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor
                     o_Topic.Topic.FillColor.Value = i__ARGBValue
-                Case MmMapMarkerGroupType.mmMapMarkerGroupTextColor
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor
                     o_Topic.Topic.TextColor.Value = i__ARGBValue
             End Select
 
@@ -480,24 +480,24 @@ Friend Class clsMarker
         Try
             Select Case e__Type
 
-                Case MmMapMarkerGroupType.mmMapMarkerGroupPriority
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority
                     f_WriteTaskPriority(o_Topic.Topic.Task, _
                                         MmTaskPriority.mmTaskPriorityNone)
 
-                Case MmMapMarkerGroupType.mmMapMarkerGroupComplete '2009/01/28
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage '2009/01/28
                     ' Removal writes -1 as the percent complete, not 0.
                     f_WriteTaskComplete(o_Topic.Topic.Task, -1)
 
-                Case MmMapMarkerGroupType.mmMapMarkerGroupResource '2009/10/30
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeResource '2009/10/30
                     f_WriteTaskResources(o_Topic.Topic.Task, _
                                 f_ResourceReformat(f_ResourceRemove(o_Topic.Topic.Task.Resources, s__Label)))
-                Case MmMapMarkerGroupType.mmMapMarkerGroupLabel, MmMapMarkerGroupType.mmMapMarkerGroupLabelText '2012/03/06 added LabelText.
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTag, MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker '2012/03/06 added LabelText.
                     o_Topic.Topic.TextLabels.RemoveTextLabel(s__Label)
-                Case MmMapMarkerGroupType.mmMapMarkerGroupCategory '2009/10/08
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel '2009/10/08
                     o_Topic.Topic.Task.Categories = _
                                     f_ResourceReformat(f_ResourceRemove(o_Topic.Topic.Task.Categories, s__Label))
-                Case MmMapMarkerGroupType.mmMapMarkerGroupIconStock, _
-                    MmMapMarkerGroupType.mmMapMarkerGroupIconCustom
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon, _
+                    MmMapMarkerGroupType.mmMapMarkerGroupTypeSingleIcon
                     Select Case e__IconType
 
                         Case MmIconType.mmIconTypeStock
@@ -510,11 +510,11 @@ Friend Class clsMarker
                                 o_Topic(False).RemoveCustomIcon(o__CustomIcon.SecondarySig)
                             End If
                     End Select
-                Case MmMapMarkerGroupType.mmMapMarkerGroupFillColor
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor
                     ' Removing a colour marker resets the colour to automatic instead of writing a
                     ' specific value.
                     o_Topic.Topic.FillColor.SetAutomatic()
-                Case MmMapMarkerGroupType.mmMapMarkerGroupTextColor
+                Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor
                     o_Topic.Topic.TextColor.SetAutomatic()
             End Select
         Catch ex As Exception
@@ -567,23 +567,23 @@ Friend Class clsMarker
                                 f_Quote(s_Keywords), _
                                 f_Quote(ImageKey))
         Select Case e__Type
-            Case MmMapMarkerGroupType.mmMapMarkerGroupPriority
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority
                 Dump = Dump & f_Format("Priority=%1% ", _
                                         f_IndexToPriorityEnum(i__Index).ToString)
-            Case MmMapMarkerGroupType.mmMapMarkerGroupComplete
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage
                 Dump = Dump & f_Format("PercentComplete=%1%% ", _
                                         f_IndexToPercentCompleteValue(i__Index).ToString)
-            Case MmMapMarkerGroupType.mmMapMarkerGroupResource
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeResource
                 Dump = Dump & f_Format("Resource=%1% ", _
                                          f_Quote(s__Label))
-            Case MmMapMarkerGroupType.mmMapMarkerGroupLabel, MmMapMarkerGroupType.mmMapMarkerGroupLabelText '2012/03/06 added LabelText.
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTag, MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker '2012/03/06 added LabelText.
                 Dump = Dump & f_Format("Label=%1% ", _
                                          f_Quote(s__Label))
-            Case MmMapMarkerGroupType.mmMapMarkerGroupCategory
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel
                 Dump = Dump & f_Format("Category=%1% ", _
                                          f_Quote(s__Label))
-            Case MmMapMarkerGroupType.mmMapMarkerGroupIconStock, _
-                MmMapMarkerGroupType.mmMapMarkerGroupIconCustom
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon, _
+                MmMapMarkerGroupType.mmMapMarkerGroupTypeSingleIcon
                 Select Case e__IconType
                     Case MmIconType.mmIconTypeStock
                         Dump = Dump & f_Format("%1%/%2% ", _
@@ -594,8 +594,8 @@ Friend Class clsMarker
                                                 f_Quote(e__IconType.ToString, "mmIconType"), _
                                                 f_Quote(o__CustomIcon.PrimarySig))
                 End Select
-            Case MmMapMarkerGroupType.mmMapMarkerGroupFillColor, _
-                MmMapMarkerGroupType.mmMapMarkerGroupTextColor
+            Case MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor, _
+                MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor
                 Dump = Dump & f_Format("ARGB=%1%:%2%:%3%:%4% ", _
                                         f_SignWithInteger(i__ARGBValue))
             Case Else

@@ -142,7 +142,7 @@ Friend Class clsTopicPool
                 If .m_PrimaryObject IsNot Nothing Then
                     ' Entries whose primary object is not a topic are neither returned nor
                     ' removed.
-                    If .m_PrimaryObject.Type = MM.MmDocumentObjectType.mmDocumentObjectTypeTopic Then
+                    If .m_PrimaryObject.Type = MM.MmDocumentObjectType.mmDocumentObjectTopic Then
                         m_Topic = .m_PrimaryObject
                         If Utilities.f_IsTopicInScope(m_Topic) And .i_Retrievals < N_MaxRetrievals Then
                             '---  Valid primary topic reference, return it

@@ -708,8 +708,8 @@ Friend Class clsTopicWrapper
 		' A part task is not a task by IsATask and is not the percentage, priority or resource
 		' legend topic. Any non-empty task data then qualifies it.
 		If IsATask Then Return False
-		If IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypePercentageComplete) Then Return False
-		If IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypePriority) Then Return False
+		If IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage) Then Return False
+		If IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority) Then Return False
 		If IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeResource) Then Return False
 		Return Not m__Task.IsEmpty
 	End Function
@@ -721,7 +721,7 @@ Friend Class clsTopicWrapper
 		Get
 			' A topic is a task when it has a readable, writable percentage of 0 or more. The
 			' percentage-complete legend topic is excluded even though it carries a percentage.
-			Static b_Result As Boolean = HasPercentComplete And Not IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypePercentageComplete)
+			Static b_Result As Boolean = HasPercentComplete And Not IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage)
 			Return b_Result
 		End Get
 	End Property
@@ -977,7 +977,7 @@ Friend Class clsTopicWrapper
 		Dim b_Result As Boolean = False
 		' The priority legend topic is left out of both HasTaskPriority and NoTaskPriority, so
 		' both are False for it.
-		If TaskFinishNotHidden AndAlso Not IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypePriority) Then
+		If TaskFinishNotHidden AndAlso Not IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority) Then
 			b_Result = HasPriority
 		End If
 		Return b_Result
@@ -991,7 +991,7 @@ Friend Class clsTopicWrapper
 	End Property
 	Private Function f_NoTaskPriority() As Boolean
 		Dim b_Result As Boolean = False
-		If TaskFinishNotHidden AndAlso Not IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypePriority) Then
+		If TaskFinishNotHidden AndAlso Not IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority) Then
 			b_Result = Not HasPriority
 		End If
 		Return b_Result
@@ -1392,15 +1392,15 @@ Friend Class clsTopicWrapper
 		s_Result &= Commons.f_Format("clsTopicWrapper.IsGroupLegend = <%1%>%n%", IsGroupLegend.ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
 		s_Result &= Commons.f_Format("clsTopicWrapper.IsIncompleteTask = <%1%>%n%", IsIncompleteTask.ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
 		s_Result &= Commons.f_Format("clsTopicWrapper.IsMainTopic = <%1%>%n%", IsMainTopic.ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypeCategory) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeCategory).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypeCategory) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
 		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypeFillColor) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
 		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypeIcon) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypePercentageComplete) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypePercentageComplete).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypePriority) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypePriority).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypePercentageComplete) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypePriority) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
 		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypeResource) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeResource).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
 		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypeSingleIcon) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeSingleIcon).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypeSingleTextLabel) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeSingleTextLabel).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypeTextColor) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextColor).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypeSingleTextLabel) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTag).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypeTextColor) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
 		s_Result &= Commons.f_Format("clsTopicWrapper.IsMarkerLegendByType(mmMapMarkerGroupTypeTextLabel) = <%1%>%n%", IsMarkerLegendByType(MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel).ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
 		s_Result &= Commons.f_Format("clsTopicWrapper.IsPartTask = <%1%>%n%", IsPartTask.ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
 		s_Result &= Commons.f_Format("clsTopicWrapper.IsStartedTask = <%1%>%n%", IsStartedTask.ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")

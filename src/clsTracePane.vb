@@ -441,7 +441,7 @@ Friend Class clsTracePane
           If Utilities.f_IsDocumentActive() Then
               ' Selection is 1-based. Objects that are not topics are skipped.
               For i = 1 To m_MindManager.ActiveDocument.Selection.Count
-                  If m_MindManager.ActiveDocument.Selection.Item(i).Type = MmDocumentObjectType.mmDocumentObjectTypeTopic Then
+                  If m_MindManager.ActiveDocument.Selection.Item(i).Type = MmDocumentObjectType.mmDocumentObjectTopic Then
                       o_Topic = DirectCast(m_MindManager.ActiveDocument.Selection.Item(i), Topic)
                       With New clsSignatureList(o_Topic)
                           If .Count > 0 Then
@@ -458,7 +458,7 @@ Friend Class clsTracePane
           If Utilities.f_IsDocumentActive() Then
               With m_MindManager.ActiveDocument
                   If .Selection.Count > 0 Then
-                      If .Selection.PrimaryObject.Type = MmDocumentObjectType.mmDocumentObjectTypeTopic Then
+                      If .Selection.PrimaryObject.Type = MmDocumentObjectType.mmDocumentObjectTopic Then
                           With New clsTopicWrapper(.Selection.PrimaryTopic, False)
                               Utilities.p_Trace(i_TraceLevel, .Dump(), False)
                           End With

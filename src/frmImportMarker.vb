@@ -95,15 +95,15 @@ Friend Class frmImportMarker
         p_SetMarkerName(o_ImportMarker.s__MarkerName)
 
         Select Case o_ImportMarker.e__GroupType
-            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypePriority
+            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority
                 lblIconCaption.Text = Utilities.f_GetMessage(310, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
                 p_SetImage(Utilities.f_IndexToPriorityName(o_ImportMarker.i__Value))
-            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypePercentComplete
+            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage
                 lblIconCaption.Text = Utilities.f_GetMessage(312, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
                 p_SetImage(Utilities.f_IndexToPercentCompleteName(o_ImportMarker.i__Value))
             ' Flags and smart tags use the same label icon as stamps.
-            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkersGroupTypeFlag, _
-                Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkersGroupTypeSmartTag
+            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFlag, _
+                Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeSmartTag
                 lblIconCaption.Text = Utilities.f_GetMessage(315, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
                 p_SetImage("label_16")
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeResource
@@ -112,8 +112,8 @@ Friend Class frmImportMarker
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeStamp
                 lblIconCaption.Text = Utilities.f_GetMessage(318, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
                 p_SetImage("label_16")
-            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkersGroupTypeOther, _
-                Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkersGroupTypeUser
+            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeOther, _
+                Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeUser
                 lblIconCaption.Text = Utilities.f_GetMessage(319, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
                 Dim e_IconType As Mindjet.MindManager.Interop.MmIconType = o_ImportMarker.e__IconType
                 ' Only system icons set an image here, using s__Value as the resource name.

@@ -18,7 +18,7 @@ Module Program
         o_AddIn.OnStartupComplete(a_Custom)
 
         Dim f_Window As New HostWindow(m_App)
-        AddHandler f_Window.FormClosed, Sub()
+        AddHandler f_Window.FormClosing, Sub()
                                             o_AddIn.OnBeginShutdown(a_Custom)
                                             o_AddIn.OnDisconnection(ext_DisconnectMode.ext_dm_HostShutdown, a_Custom)
                                         End Sub
