@@ -67,8 +67,17 @@ Namespace Mindjet.MindManager.Interop
             End Get
         End Property
 
-        ''' <summary>True for the pane on show; the host window sets it when the user picks a pane.</summary>
+        Private b__Visible As Boolean
+
+        ''' <summary>True for the pane on show (the last one activated).</summary>
         Public Property Visible As Boolean
+            Get
+                Return b__Visible
+            End Get
+            Friend Set(value As Boolean)
+                b__Visible = value
+            End Set
+        End Property
 
         ''' <summary>Shows this pane and hides the others (one pane is on show at a time).</summary>
         Public Sub Activate()
