@@ -284,11 +284,11 @@ Public Class clsImportMarkers
         With o_Marker
             .s__MarkerName = ""
             .e__GroupType = MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon
-            ' A system icon with an empty image name shows no picture in the form.
+            ' The form shows a system icon by its image name, the stock icon's name.
             .e__IconType = MmIconType.mmIconTypeSystemIcon
             .i__ARGBValue = 0
             .i__Value = CInt(e_Icon)
-            .s__Value = ""
+            .s__Value = e_Icon.ToString().Replace("mmStockIcon", "")
         End With
         p_AddCandidate(f_ValueKey(MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon, CInt(e_Icon)), o_Marker)
     End Sub

@@ -113,7 +113,8 @@ Friend Class frmImportMarker
                 lblIconCaption.Text = Utilities.f_GetMessage(318, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
                 p_SetImage("label_16")
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeOther, _
-                Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeUser
+                Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeUser, _
+                Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon
                 lblIconCaption.Text = Utilities.f_GetMessage(319, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
                 Dim e_IconType As Mindjet.MindManager.Interop.MmIconType = o_ImportMarker.e__IconType
                 ' Only system icons set an image here, using s__Value as the resource name.
@@ -128,6 +129,13 @@ Friend Class frmImportMarker
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeLineStyle
                 lblIconCaption.Text = Utilities.f_GetMessage(321, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
                 p_SetSwatch("swatch_16", o_ImportMarker.i__ARGBValue)
+            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor, _
+                Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor
+                lblIconCaption.Text = Utilities.f_GetMessage(322, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                p_SetSwatch("swatch_16", o_ImportMarker.i__ARGBValue)
+            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel
+                lblIconCaption.Text = Utilities.f_GetMessage(323, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                p_SetImage("label_16")
         End Select
     End Sub
     Private Sub p_SetMarkerName(Optional ByVal s_MarkerName As String = "")

@@ -1,5 +1,3 @@
-Imports Mindjet.MindManager.Interop
-
 ''' <summary>J35: the Help command and F1 in a dialogue open the .chm beside the DLL in the viewer stand-in.</summary>
 Public Class HelpTests
 
@@ -9,7 +7,7 @@ Public Class HelpTests
         Environment.SetEnvironmentVariable("HH_STANDIN_LOG", s_Log)
         Environment.SetEnvironmentVariable("HH_STANDIN_VIEWER", "true")
         HelpModule.p_PutStandInsOnPath()
-        Dim s_Chm As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(PowerMarkersMM9.Connect).Assembly.Location), "PowerMarkers.chm")
+        Dim s_Chm As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PowerMarkers.chm")
         Try
             Using o_Host As New HostSession()
                 o_Host.Command("Help").Execute()
@@ -17,7 +15,7 @@ Public Class HelpTests
 
                 ' F1 in the Configure dialogue (KeyPreview), then the dialogue is cancelled.
                 Using o_Answerer As New ModalAnswerer(Function(o_Form)
-                                                          SendKeys.SendWait("{F1}")
+                                                          HelpModule.p_PressF1(o_Form)
                                                           Return DialogResult.Cancel
                                                       End Function)
                     o_Host.Command("Configure").Execute()
@@ -42,6 +40,11 @@ Friend Module HelpModule
         If Not s_Path.Split(IO.Path.PathSeparator).Any(Function(s) IO.File.Exists(IO.Path.Combine(s, "hh.exe"))) Then
             Environment.SetEnvironmentVariable("PATH", s_Bin & IO.Path.PathSeparator & s_Path)
         End If
+    End Sub
+
+    ''' <summary>F1 as the form sees it first (KeyPreview).</summary>
+    Friend Sub p_PressF1(ByVal o_Form As Form)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(o_Form, {New KeyEventArgs(Keys.F1)})
     End Sub
 
     ''' <summary>The viewer stand-in runs on its own: waits up to 5 s for the log to hold i_Count lines.</summary>
