@@ -55,10 +55,10 @@ Private Function f_FYearMonth() As Integer
         Dim i_Result As Integer
 
         i_Result = 1
-        If Utilities.o_Options Is Nothing Then
+        If Utilities.o_Options Is Nothing OrElse FYearHighestIndex < Utilities.o_Options.FYearIndex Then
         Else
-            ' Relies on the arrays having been filled by FYearHighestIndex and on FYearIndex being
-            ' an index within them. Without options the fiscal year starts in January.
+            ' Reading FYearHighestIndex above loads the arrays, also in a calendar made anew after
+            ' the date changed. Without options the fiscal year starts in January.
             i_Result = i__FYearMonths(Utilities.o_Options.FYearIndex)
         End If
 
@@ -69,7 +69,7 @@ Private Function f_FYearDay() As Integer
         Dim i_Result As Integer
 
         i_Result = 1
-        If Utilities.o_Options Is Nothing Then
+        If Utilities.o_Options Is Nothing OrElse FYearHighestIndex < Utilities.o_Options.FYearIndex Then
         Else
             i_Result = i__FYearDays(Utilities.o_Options.FYearIndex)
         End If

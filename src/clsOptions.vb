@@ -650,6 +650,8 @@ Friend Class clsOptions
             ' reset to 0 rather than clamped. An empty combo gives SelectedIndex -1, which is
             ' stored as 0; an index past FYearHighestIndex also becomes 0.
             If i__FYearIndex <> value Then
+                ' A new calendar, so that the fiscal dates follow the new start at once.
+                p_DestroyCalendar()
                 p_RefreshCalendar()
                 ' A value that was already the current one skips this whole block, including the
                 ' write.

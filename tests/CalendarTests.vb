@@ -78,4 +78,27 @@ Public Class CalendarTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' After the date changes the next update builds a new calendar (AutoMarkers.vb:441); fiscal rules
+    ''' must still work on it.
+    ''' </summary>
+    <Fact>
+    Public Sub NewDayCalendar_FiscalRulesStillHold()
+        Using o_Host As New HostSession(b_Connect:=False)
+            o_Host.Doc.MapMarkerGroups.AddMarkerGroup("Fiscal =", MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon) _
+                .AddIconMarker("This FY $ duedate:this:fyear", MmStockIcon.mmStockIconArrowDown)
+            Dim m_Due As Topic = o_Host.Topic("Test").AddSubTopic("Due")
+            m_Due.Task.DueDate = Date.Today
+            o_Host.Connect()
+            ' What p_RefreshCalendar does once the date has changed.
+            PowerMarkersMM9.AutoMarkers.o_Calendar = New PowerMarkersMM9.clsCalendar
+            Using o_Answerer As New ModalAnswerer(Function(f) DialogResult.OK)
+                o_Host.Command("Active").Execute()
+                Assert.Empty(o_Answerer.Seen)
+            End Using
+
+            Assert.True(m_Due.Icons.ContainsStockIcon(MmStockIcon.mmStockIconArrowDown))
+        End Using
+    End Sub
+
 End Class

@@ -78,14 +78,11 @@ Public Class OptionsTests
         End Try
     End Sub
 
-    ''' <summary>J12: Auto checks Auto and Active and disables Update; with no map open only About and Help stay enabled.</summary>
+    ''' <summary>J12: with no map open only About and Help stay enabled (Auto mode's states: RollupTests).</summary>
     <Fact>
-    Public Sub ButtonStates_FollowAutoModeAndTheOpenMap()
+    Public Sub ButtonStates_WithNoMapOpen_OnlyAboutAndHelpEnabled()
         Using o_Host As New HostSession()
-            Assert.Equal("enabled", f_State(o_Host, "Update"))
-            o_Host.Command("Auto").Execute()
-            Assert.Equal({"enabled checked", "enabled checked", "disabled"}, {f_State(o_Host, "Active"), f_State(o_Host, "Auto"), f_State(o_Host, "Update")})
-
+            Assert.Equal("enabled", f_State(o_Host, "Active"))
             o_Host.Doc.Close()
             Assert.Equal({"disabled", "disabled", "disabled", "disabled", "enabled", "enabled"},
                          {"Active", "Configure", "Auto", "Update", "About", "Help"}.Select(Function(s) f_State(o_Host, s)).ToArray())
