@@ -17,14 +17,14 @@ Public Class ConfigTests
     <Fact>
     Public Sub Configure_SetBehaviourAndOK_RenamesGroupWithSuffix()
         Using o_Host As New HostSession()
-            Using o_Answerer As New ConfigModalAnswerer(
+            Using o_Answerer As New ModalAnswerer(
                     Function(o_Form)
                         f_BehaviourCombo(o_Form, "Fill Colors").SelectedItem = f_BehaviourToString(enumManagedBehaviour.mgb_OrderForwards)
                         DirectCast(o_Form, PowerMarkersMM9.frmConfig).btnOK.PerformClick()
                         Return DialogResult.None
                     End Function)
                 o_Host.Command("Configure").Execute()
-                Assert.Equal({"frmConfig"}, o_Answerer.Seen)
+                Assert.Equal({"frmConfig"}, o_Answerer.Seen.Select(Function(f) f.GetType.Name))
             End Using
             Assert.Contains("Fill Colors+", o_Host.Doc.MapMarkerGroups.Cast(Of MapMarkerGroup).Select(Function(g) g.Name))
         End Using
@@ -35,7 +35,7 @@ Public Class ConfigTests
         Registry.CurrentUser.DeleteSubKeyTree(T_DefconKey, False)
         Try
             Using o_Host As New HostSession()
-                Using o_Answerer As New ConfigModalAnswerer(
+                Using o_Answerer As New ModalAnswerer(
                         Function(o_Form)
                             DirectCast(o_Form, PowerMarkersMM9.frmConfig).btnDefcon.PerformClick()
                             Return DialogResult.Cancel
@@ -81,7 +81,7 @@ Public Class ConfigTests
             Dim s_Markers As New List(Of String)
             Dim s_Summary As String = ""
 
-            Using o_Answerer As New ConfigModalAnswerer(
+            Using o_Answerer As New ModalAnswerer(
                     Function(o_Form)
                         Select Case o_Form.GetType.Name
                             Case "frmConfig"
@@ -98,13 +98,13 @@ Public Class ConfigTests
                                 If o_Import.lblMarkerName.Text = "Dave" Then o_Import.btnImport.PerformClick() Else o_Import.btnSkipMarker.PerformClick()
                                 Return DialogResult.None
                             Case Else
-                                s_Summary = ConfigModalAnswerer.f_Text(o_Form)
+                                s_Summary = ModalAnswerer.f_Text(o_Form)
                                 Return DialogResult.OK
                         End Select
                     End Function)
                 o_Host.Command("Configure").Execute()
                 ' Confirmation (message 226), one prompt per marker, then the summary.
-                Assert.Equal({"frmConfig", "MessageBoxForm", "frmImportMarker", "frmImportMarker", "MessageBoxForm"}, o_Answerer.Seen)
+                Assert.Equal({"frmConfig", "MessageBoxForm", "frmImportMarker", "frmImportMarker", "MessageBoxForm"}, o_Answerer.Seen.Select(Function(f) f.GetType.Name))
             End Using
 
             Assert.Equal({"Dave", ""}, s_Markers)
@@ -113,56 +113,6 @@ Public Class ConfigTests
             Dim o_Resources As MapMarkerGroup = o_Host.Doc.MapMarkerGroups.Cast(Of MapMarkerGroup).First(Function(g) g.Name = "Resources =")
             Assert.Contains("Dave", o_Resources.Cast(Of MapMarker).Select(Function(m) m.Label))
         End Using
-    End Sub
-
-End Class
-
-''' <summary>
-''' Like ModalAnswerer, but answers a form again each time it is shown (frmImportMarker is shown
-''' once per marker), and an answer of None leaves the form to close itself (a button was clicked).
-''' Seen holds the type names in the order answered.
-''' </summary>
-Friend Class ConfigModalAnswerer
-    Implements IDisposable
-
-    Private WithEvents o_Timer As New Timer With {.Interval = 100}
-    Private ReadOnly f_Answer As Func(Of Form, DialogResult)
-    Private ReadOnly o_Showing As New HashSet(Of Form)
-    Friend ReadOnly Seen As New List(Of String)
-
-    Friend Sub New(ByVal f_AnswerFor As Func(Of Form, DialogResult))
-        f_Answer = f_AnswerFor
-        o_Timer.Start()
-    End Sub
-
-    ''' <summary>The text of a message box (Mono keeps it in a private field), else the caption.</summary>
-    Friend Shared Function f_Text(ByVal o_Form As Form) As String
-        Dim o_Field As Reflection.FieldInfo = o_Form.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Return If(o_Field Is Nothing, o_Form.Text, CStr(o_Field.GetValue(o_Form)))
-    End Function
-
-    Private Sub o_Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles o_Timer.Tick
-        For Each o_Form As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
-            If o_Form.Modal AndAlso o_Form.Visible AndAlso o_Showing.Add(o_Form) Then
-                AddHandler o_Form.VisibleChanged, AddressOf p_Hidden
-                Seen.Add(o_Form.GetType.Name)
-                Dim e_Result As DialogResult = f_Answer(o_Form)
-                If e_Result <> DialogResult.None Then o_Form.DialogResult = e_Result
-            End If
-        Next
-    End Sub
-
-    Private Sub p_Hidden(ByVal sender As Object, ByVal e As EventArgs)
-        Dim o_Form As Form = DirectCast(sender, Form)
-        If Not o_Form.Visible Then
-            RemoveHandler o_Form.VisibleChanged, AddressOf p_Hidden
-            o_Showing.Remove(o_Form)
-        End If
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        o_Timer.Stop()
-        o_Timer.Dispose()
     End Sub
 
 End Class

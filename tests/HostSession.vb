@@ -87,13 +87,16 @@ End Class
 
 ''' <summary>
 ''' Answers the modal windows that open while it is alive (message boxes and the add-in's dialogues)
-''' from a Windows Forms timer, which ticks inside their message loops; it notes each one it answered.
+''' from a Windows Forms timer, which ticks inside their message loops: each time a window is
+''' shown, it is noted in Seen and its DialogResult set to the answer; an answer of None leaves the
+''' window to close itself (the answer clicked one of its buttons).
 ''' </summary>
 Friend Class ModalAnswerer
     Implements IDisposable
 
     Private WithEvents o_Timer As New Timer With {.Interval = 100}
     Private ReadOnly f_Answer As Func(Of Form, DialogResult)
+    Private ReadOnly o_Showing As New HashSet(Of Form)
     Friend ReadOnly Seen As New List(Of Form)
 
     Friend Sub New(ByVal f_AnswerFor As Func(Of Form, DialogResult))
@@ -101,13 +104,29 @@ Friend Class ModalAnswerer
         o_Timer.Start()
     End Sub
 
+    ''' <summary>The text of a message box (Mono keeps it in a private field), else the caption.</summary>
+    Friend Shared Function f_Text(ByVal o_Form As Form) As String
+        Dim o_Field As Reflection.FieldInfo = o_Form.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Return If(o_Field Is Nothing, o_Form.Text, CStr(o_Field.GetValue(o_Form)))
+    End Function
+
     Private Sub o_Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles o_Timer.Tick
         For Each o_Form As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
-            If o_Form.Modal AndAlso Not Seen.Contains(o_Form) Then
+            If o_Form.Modal AndAlso o_Form.Visible AndAlso o_Showing.Add(o_Form) Then
+                AddHandler o_Form.VisibleChanged, AddressOf p_Hidden
                 Seen.Add(o_Form)
-                o_Form.DialogResult = f_Answer(o_Form)
+                Dim e_Result As DialogResult = f_Answer(o_Form)
+                If e_Result <> DialogResult.None Then o_Form.DialogResult = e_Result
             End If
         Next
+    End Sub
+
+    Private Sub p_Hidden(ByVal sender As Object, ByVal e As EventArgs)
+        Dim o_Form As Form = DirectCast(sender, Form)
+        If Not o_Form.Visible Then
+            RemoveHandler o_Form.VisibleChanged, AddressOf p_Hidden
+            o_Showing.Remove(o_Form)
+        End If
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
