@@ -107,21 +107,14 @@ Namespace Mindjet.MindManager.Interop
 
     ''' <summary>The open documents.</summary>
     Public Class Documents_
-        Implements IEnumerable(Of Document)
+        Inherits HostCountedList_(Of Document)
 
         Private ReadOnly m__Application As Application
-        Private ReadOnly m__Items As New List(Of Document)()
         Private i__NewCount As Integer = 0
 
         Friend Sub New(m_Application As Application)
             m__Application = m_Application
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m__Items.Count
-            End Get
-        End Property
 
         ''' <summary>A new map with a central topic "Central Topic" and the mandatory marker groups; it becomes active.</summary>
         Public Function Add() As Document
@@ -153,14 +146,6 @@ Namespace Mindjet.MindManager.Interop
                 Return m__Items(m__Items.Count - 1)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of Document) Implements IEnumerable(Of Document).GetEnumerator
-            Return New List(Of Document)(m__Items).GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
 
     End Class
 

@@ -69,23 +69,11 @@ Namespace Mindjet.MindManager.Interop
 
     ''' <summary>Control strip types registered with the host: none in the stand-in.</summary>
     Public Class ControlStripTypeRegistry_
-        Implements IEnumerable(Of ControlStripType)
+        Inherits HostCountedList_(Of ControlStripType)
 
-        Private ReadOnly m__Items As New List(Of ControlStripType)()
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m__Items.Count
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of ControlStripType) Implements IEnumerable(Of ControlStripType).GetEnumerator
-            Return m__Items.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
+        Public Sub New()
+            MyBase.New(b_Live:=True)
+        End Sub
 
     End Class
 

@@ -74,9 +74,7 @@ Namespace Mindjet.MindManager.Interop
     End Class
 
     Public Class Controls_
-        Implements IEnumerable(Of Control)
-
-        Private ReadOnly m__Items As New List(Of Control)()
+        Inherits HostCountedList_(Of Control)
 
         Public Function AddButton(m_Command As Command) As Control
             Dim m_Control As New Control(Me, m_Command)
@@ -84,23 +82,9 @@ Namespace Mindjet.MindManager.Interop
             Return m_Control
         End Function
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m__Items.Count
-            End Get
-        End Property
-
         Friend Sub Remove(m_Control As Control)
             m__Items.Remove(m_Control)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of Control) Implements IEnumerable(Of Control).GetEnumerator
-            Return m__Items.ToList().GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
 
     End Class
 

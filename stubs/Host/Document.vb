@@ -227,90 +227,33 @@ Namespace Mindjet.MindManager.Interop
 
     ''' <summary>A snapshot of document objects, 1-based.</summary>
     Public Class Range_
-        Implements IEnumerable(Of DocumentObject)
-
-        Private ReadOnly m__Items As List(Of DocumentObject)
+        Inherits HostIndexedList_(Of DocumentObject)
 
         Friend Sub New(m_Items As List(Of DocumentObject))
-            m__Items = m_Items
+            MyBase.New(m_Items, b_Live:=True)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m__Items.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(index As Integer) As DocumentObject
-            Get
-                Return m__Items(index - 1)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of DocumentObject) Implements IEnumerable(Of DocumentObject).GetEnumerator
-            Return m__Items.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
 
     End Class
 
     ''' <summary>A snapshot of topics, 1-based.</summary>
     Public Class Topics_
-        Implements IEnumerable(Of Topic)
-
-        Private ReadOnly m__Items As List(Of Topic)
+        Inherits HostIndexedList_(Of Topic)
 
         Friend Sub New(m_Items As IEnumerable(Of Topic))
-            m__Items = New List(Of Topic)(m_Items)
+            MyBase.New(New List(Of Topic)(m_Items), b_Live:=True)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m__Items.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(index As Integer) As Topic
-            Get
-                Return m__Items(index - 1)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of Topic) Implements IEnumerable(Of Topic).GetEnumerator
-            Return m__Items.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
 
     End Class
 
     ''' <summary>The document's selection, 1-based; the first item is the primary object.</summary>
     Public Class Selection_
-        Implements IEnumerable(Of DocumentObject)
+        Inherits HostIndexedList_(Of DocumentObject)
 
         Private ReadOnly m__Document As Document
-        Private ReadOnly m__Items As New List(Of DocumentObject)()
 
         Friend Sub New(m_Document As Document)
             m__Document = m_Document
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m__Items.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(index As Integer) As DocumentObject
-            Get
-                Return m__Items(index - 1)
-            End Get
-        End Property
 
         Public ReadOnly Property PrimaryObject As DocumentObject
             Get
@@ -344,14 +287,6 @@ Namespace Mindjet.MindManager.Interop
         Friend Sub p_Clear()
             m__Items.Clear()
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of DocumentObject) Implements IEnumerable(Of DocumentObject).GetEnumerator
-            Return New List(Of DocumentObject)(m__Items).GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
 
     End Class
 

@@ -5,10 +5,9 @@ Namespace Mindjet.MindManager.Interop
 
     ''' <summary>The marker groups of a map, in order.</summary>
     Public Class MapMarkerGroups
-        Implements IEnumerable(Of MapMarkerGroup)
+        Inherits HostList_(Of MapMarkerGroup)
 
         Private ReadOnly m__Document As Document
-        Friend ReadOnly m__Items As New List(Of MapMarkerGroup)()
 
         Friend Sub New(m_Document As Document)
             m__Document = m_Document
@@ -20,23 +19,14 @@ Namespace Mindjet.MindManager.Interop
             Return m_Group
         End Function
 
-        Public Function GetEnumerator() As IEnumerator(Of MapMarkerGroup) Implements IEnumerable(Of MapMarkerGroup).GetEnumerator
-            Return New List(Of MapMarkerGroup)(m__Items).GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
-
     End Class
 
     ''' <summary>A marker group: name, type, mutual exclusion, read-only flag and markers (1-based).</summary>
     Public Class MapMarkerGroup
-        Implements IEnumerable(Of MapMarker)
+        Inherits HostIndexedList_(Of MapMarker)
 
         Private ReadOnly m__Groups As MapMarkerGroups
         Private ReadOnly e__Type As MmMapMarkerGroupType
-        Friend ReadOnly m__Markers As New List(Of MapMarker)()
 
         Friend Sub New(m_Groups As MapMarkerGroups, s_Name As String, e_Type As MmMapMarkerGroupType)
             m__Groups = m_Groups
@@ -55,20 +45,8 @@ Namespace Mindjet.MindManager.Interop
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m__Markers.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(index As Integer) As MapMarker
-            Get
-                Return m__Markers(index - 1)
-            End Get
-        End Property
-
         Private Function f_Add(m_Marker As MapMarker) As MapMarker
-            m__Markers.Add(m_Marker)
+            m__Items.Add(m_Marker)
             Return m_Marker
         End Function
 
@@ -92,14 +70,6 @@ Namespace Mindjet.MindManager.Interop
         Public Sub Delete()
             m__Groups.m__Items.Remove(Me)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of MapMarker) Implements IEnumerable(Of MapMarker).GetEnumerator
-            Return New List(Of MapMarker)(m__Markers).GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
 
     End Class
 

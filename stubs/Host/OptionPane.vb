@@ -5,9 +5,7 @@
 Namespace Mindjet.MindManager.Interop
 
     Public Class OptionPanes_
-        Implements IEnumerable(Of OptionPane)
-
-        Private ReadOnly m__Items As New List(Of OptionPane)()
+        Inherits HostIndexedList_(Of OptionPane)
 
         Public Function Add(i_HWnd As Integer, s_Title As String) As OptionPane
             Dim m_Pane As New OptionPane(Me, i_HWnd, s_Title)
@@ -15,30 +13,9 @@ Namespace Mindjet.MindManager.Interop
             Return m_Pane
         End Function
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m__Items.Count
-            End Get
-        End Property
-
-        ''' <summary>1-based.</summary>
-        Default Public ReadOnly Property Item(i_Index As Integer) As OptionPane
-            Get
-                Return m__Items(i_Index - 1)
-            End Get
-        End Property
-
         Friend Sub Remove(m_Pane As OptionPane)
             m__Items.Remove(m_Pane)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of OptionPane) Implements IEnumerable(Of OptionPane).GetEnumerator
-            Return m__Items.ToList().GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
 
     End Class
 

@@ -52,12 +52,14 @@ Namespace Mindjet.MindManager.Interop
     End Class
 
     Public Class RibbonTabs_
-        Implements IEnumerable(Of RibbonTab)
+        Inherits HostList_(Of RibbonTab)
 
-        Private ReadOnly m__Items As New List(Of RibbonTab) From {
-            New RibbonTab("Home", "urn:host-standin:tab:home", MmRibbonTab.mmRibbonTabMMHome),
-            New RibbonTab("View", "urn:host-standin:tab:view", MmRibbonTab.mmRibbonTabMMView),
-            New RibbonTab("Tools", "urn:host-standin:tab:tools", MmRibbonTab.mmRibbonTabMMTools)}
+        Public Sub New()
+            MyBase.New(New List(Of RibbonTab) From {
+                New RibbonTab("Home", "urn:host-standin:tab:home", MmRibbonTab.mmRibbonTabMMHome),
+                New RibbonTab("View", "urn:host-standin:tab:view", MmRibbonTab.mmRibbonTabMMView),
+                New RibbonTab("Tools", "urn:host-standin:tab:tools", MmRibbonTab.mmRibbonTabMMTools)})
+        End Sub
 
         Public Function FindRibbonTab(e_Tab As MmRibbonTab) As RibbonTab
             Return m__Items.FirstOrDefault(Function(o) o.Kind = e_Tab)
@@ -76,14 +78,6 @@ Namespace Mindjet.MindManager.Interop
                 m__Items.Add(o_Tab)
             End If
             Return o_Tab
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator(Of RibbonTab) Implements IEnumerable(Of RibbonTab).GetEnumerator
-            Return m__Items.ToList().GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
         End Function
 
     End Class
@@ -122,9 +116,7 @@ Namespace Mindjet.MindManager.Interop
     End Class
 
     Public Class RibbonGroups_
-        Implements IEnumerable(Of RibbonGroup)
-
-        Private ReadOnly m__Items As New List(Of RibbonGroup)()
+        Inherits HostList_(Of RibbonGroup)
 
         ''' <summary>A 1-based index inside the list inserts there; any other index appends.</summary>
         Public Function Add(i_Index As Integer, s_Caption As String, s_Uri As String, s_ImagePath As String) As RibbonGroup
@@ -144,14 +136,6 @@ Namespace Mindjet.MindManager.Interop
         Friend Sub Remove(o_Group As RibbonGroup)
             m__Items.Remove(o_Group)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of RibbonGroup) Implements IEnumerable(Of RibbonGroup).GetEnumerator
-            Return m__Items.ToList().GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
 
     End Class
 

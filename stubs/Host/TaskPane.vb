@@ -4,9 +4,7 @@
 Namespace Mindjet.MindManager.Interop
 
     Public Class TaskPanes_
-        Implements IEnumerable(Of TaskPane)
-
-        Private ReadOnly m__Items As New List(Of TaskPane)()
+        Inherits HostIndexedList_(Of TaskPane)
 
         ''' <summary>Adds a pane and makes it the active (visible) one.</summary>
         Public Function Add(i_HWnd As Integer, s_IconPath As String, s_Caption As String, s_TabCaption As String) As TaskPane
@@ -16,30 +14,9 @@ Namespace Mindjet.MindManager.Interop
             Return m_Pane
         End Function
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m__Items.Count
-            End Get
-        End Property
-
-        ''' <summary>1-based.</summary>
-        Default Public ReadOnly Property Item(i_Index As Integer) As TaskPane
-            Get
-                Return m__Items(i_Index - 1)
-            End Get
-        End Property
-
         Friend Sub Remove(m_Pane As TaskPane)
             m__Items.Remove(m_Pane)
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of TaskPane) Implements IEnumerable(Of TaskPane).GetEnumerator
-            Return m__Items.ToList().GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
 
     End Class
 

@@ -936,27 +936,11 @@ Namespace Mindjet.MindManager.Interop
     End Class
 
     Public Class Relationships_
-        Implements IEnumerable(Of Relationship)
-
-        Private ReadOnly m__Items As List(Of Relationship)
+        Inherits HostCountedList_(Of Relationship)
 
         Friend Sub New(m_Items As IEnumerable(Of Relationship))
-            m__Items = New List(Of Relationship)(m_Items)
+            MyBase.New(New List(Of Relationship)(m_Items), b_Live:=True)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m__Items.Count
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of Relationship) Implements IEnumerable(Of Relationship).GetEnumerator
-            Return m__Items.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
 
     End Class
 
