@@ -667,16 +667,15 @@ Module Events
     End Sub
 
     ''' <summary>
-    ''' Blocks the caller until the form closes. The field is cleared afterwards, so the next
-    ''' p_TimedSplash call creates a fresh hidden form.
+    ''' Blocks the caller until the form closes. The form is its own, not o_frmSplash, so the
+    ''' timed splash on an idle tick never closes it.
     ''' </summary>
     Friend Sub p_ModalSplash()
 
         If o_Options.ShowSplash Then
-            o_frmSplash = New frmSplash
-            o_frmSplash.ShowDialog()
-            o_frmSplash.Dispose()
-            o_frmSplash = Nothing
+            Dim o_frmModal As New frmSplash
+            o_frmModal.ShowDialog()
+            o_frmModal.Dispose()
         End If
 
     End Sub

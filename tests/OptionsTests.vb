@@ -111,6 +111,43 @@ Public Class OptionsTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' J11: ticking the splash on the options page shows it at once; it stays up while the host's
+    ''' idle ticks arrive, and every setting of that submit is saved.
+    ''' </summary>
+    <Fact>
+    Public Sub OptionsPage_TickSplash_StaysUpThroughIdleAndSavesEverySetting()
+        HostSession.DeleteOption("FocusWhenSelecting")
+        Try
+            Using o_Host As New HostSession()
+                ' A UI that has stood still: idle ticks run the timed splash.
+                GetType(PowerMarkersMM9.Connect).Assembly.GetType("PowerMarkersMM9.Events") _
+                    .GetField("b_UIReady", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, True)
+                Dim m_Pane As OptionPane = o_Host.App.OptionPanes(1)
+                m_Pane.RaiseInitializeData()
+                Dim o_Form As PowerMarkersMM9.frmOptions = CType(System.Windows.Forms.Control.FromHandle(New IntPtr(m_Pane.hWnd)), PowerMarkersMM9.frmOptions)
+                o_Form.chkShowSplash.Checked = True
+                o_Form.chkFocusWhenSelecting.Checked = True
+                Dim b_UpAfterIdle As Boolean = False
+                Using o_Answerer As New ModalAnswerer(Function(f)
+                                                          o_Host.Idle(3)
+                                                          b_UpAfterIdle = f.Visible AndAlso Not f.IsDisposed
+                                                          Return DialogResult.OK
+                                                      End Function)
+                    m_Pane.RaiseSubmit()
+                    Assert.Single(o_Answerer.Seen.OfType(Of PowerMarkersMM9.frmSplash))
+                End Using
+                Assert.True(b_UpAfterIdle)
+                Using o_Key As RegistryKey = Registry.CurrentUser.OpenSubKey(HostSession.T_OptionsKey)
+                    Assert.Equal({1, 1}, {o_Key.GetValue("ShowSplash"), o_Key.GetValue("FocusWhenSelecting")})
+                End Using
+            End Using
+        Finally
+            HostSession.SetOption("ShowSplash", 0)
+            HostSession.DeleteOption("FocusWhenSelecting")
+        End Try
+    End Sub
+
     ''' <summary>J4: the LogFile option writes a log with a session header in the user's documents folder.</summary>
     <Fact>
     Public Sub LogFileOption_WritesSessionHeaderInDocuments()
