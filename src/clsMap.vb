@@ -130,7 +130,7 @@ Friend Class clsMap
 
     ' Only map and blank-map documents are valid. For any other type, the baseline conversion,
     ' mode restore and all Notify handlers do nothing.
-    b__IsValidMap = ((m__Document.Type = MmDocumentType.mmDocTypeMap) Or (m__Document.Type = MmDocumentType.mmDocTypeTemplate))
+    b__IsValidMap = ((m__Document.Type = MmDocumentType.mmDocTypeMap) Or (m__Document.Type = MmDocumentType.mmDocTypeBlankMap))
 
 
     Me.o__ManagedMarkerSet = New clsMapMarkerSet(Me)
@@ -257,7 +257,7 @@ Friend Class clsMap
             ' moved by the same baseline.
             For Each o_Topic In m__Document.Range(MmRange.mmRangeMap, True)
               o_TopicWrap = New clsTopicWrapper(o_Topic, b__HideCompletedTasks)
-              If o_TopicWrap.HasDate Then
+              If o_TopicWrap.HasStartDate Or o_TopicWrap.HasDueDate Then
 
                 Try
                   With o_Topic

@@ -10,6 +10,7 @@ Public Class MapStateTests
             o_Attributes.SetAttributeValue("Baseline.Date", "2020-01-01")
             o_Attributes.SetAttributeValue("Baseline.Format", "yyyy-MM-dd")
             o_Attributes.SetAttributeValue("Baseline.Prompt", "When does the project start?")
+            o_Host.Topic("API").Task.StartDate = #1/6/2020#
             o_Host.Topic("API").Task.DueDate = #1/15/2020#
             Dim s_Prompt As String = ""
 
@@ -26,10 +27,29 @@ Public Class MapStateTests
             End Using
 
             Assert.Equal("When does the project start?", s_Prompt)
-            Assert.Equal(#6/15/2024#, o_Host.Topic("API").Task.DueDate)
+            ' A task with both dates keeps both, each moved by the same baseline.
+            Assert.Equal({#6/6/2024#, #6/15/2024#}, {o_Host.Topic("API").Task.StartDate, o_Host.Topic("API").Task.DueDate})
             For Each s_Name As String In {"Baseline.Date", "Baseline.Format", "Baseline.Prompt"}
                 Assert.False(o_Attributes.HasAttribute(s_Name), s_Name)
             Next
+        End Using
+    End Sub
+
+    ''' <summary>Only maps are managed: a template with baseline attributes keeps its dates and attributes.</summary>
+    <Fact>
+    Public Sub OpenTemplateWithBaseline_KeepsItsDatesAndAttributes()
+        Using o_Host As New HostSession(b_Connect:=False)
+            Dim o_Attributes As Attributes_ = o_Host.Doc.CentralTopic.Attributes("PowerMarkers")
+            o_Attributes.SetAttributeValue("Baseline.Date", "2020-01-01")
+            o_Attributes.SetAttributeValue("Baseline.Format", "yyyy-MM-dd")
+            o_Host.Topic("API").Task.StartDate = #1/6/2020#
+            o_Host.Topic("API").Task.DueDate = #1/15/2020#
+            o_Host.Doc.SaveAs(IO.Path.Combine(o_Host.Home, "Sample.mmat"))
+            o_Host.Connect()
+
+            Assert.Equal({#1/6/2020#, #1/15/2020#}, {o_Host.Topic("API").Task.StartDate, o_Host.Topic("API").Task.DueDate})
+            Assert.True(o_Attributes.HasAttribute("Baseline.Date"))
+            Assert.True(o_Attributes.HasAttribute("Baseline.Format"))
         End Using
     End Sub
 

@@ -22,10 +22,11 @@ Namespace Mindjet.MindManager.Interop
         mmDocumentObjectRelationship = 3
     End Enum
 
-    ''' <summary>A stand-in map is a map, or a template when its file name ends with .mmat.</summary>
+    ''' <summary>A stand-in map is a map, or a template when its file name ends with .mmat; it is never a blank map.</summary>
     Public Enum MmDocumentType
         mmDocTypeMap = 1
         mmDocTypeTemplate = 2
+        mmDocTypeBlankMap = 3
     End Enum
 
     Public Enum MmDurationUnit
