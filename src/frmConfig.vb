@@ -516,6 +516,9 @@ Friend Class frmConfig
         Dim c_Count As Integer
         If Utilities.o_Maps.HasActiveMap Then
 
+            Me.o__Map.ManagedMarkerSet.HasCustomConfig = True
+            Me.o__Map.ManagedMarkerSet.HasConfiguration = False
+
             'write map settings
             Me.o__Map.ManagedMarkerSet.RollupCT(True) = Me.b__RollupCT
             Me.o__Map.ManagedMarkerSet.IncludeFiltered(True) = Me.b__IncludeFiltered
@@ -526,9 +529,6 @@ Friend Class frmConfig
             For c_Count = 0 To Me.i__GroupCount - 1
                 Me.o__GroupSettings(c_Count).UnloadToDocument()
             Next
-
-            Me.o__Map.ManagedMarkerSet.HasCustomConfig = True
-            Me.o__Map.ManagedMarkerSet.HasConfiguration = False
         End If
     End Sub
 

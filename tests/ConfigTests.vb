@@ -71,6 +71,79 @@ Public Class ConfigTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' OK on a map that follows the default configuration stores the map flags that the dialogue
+    ''' shows, so they are read back when it opens again.
+    ''' </summary>
+    <Fact>
+    Public Sub ConfigureOK_OnAMapFollowingTheDefaults_KeepsItsMapFlags()
+        Registry.CurrentUser.DeleteSubKeyTree(T_DefconKey, False)
+        Try
+            Using o_Host As New HostSession()
+                With o_Options
+                    .DefconRollupCT = True
+                    .DefconIncludeFiltered = True
+                    .DefconIgnoreLegends = False
+                    .DefconBehaviours.Add(MmMapMarkerGroupType.mmMapMarkerGroupTypeResource, "Resources", enumManagedBehaviour.mgb_Combining)
+                    .DefconBehaviours.Save()
+                End With
+                Dim o_Map As Document = o_Host.App.Documents.Add()
+                o_Map.MapMarkerGroups.AddMarkerGroup("Resources", MmMapMarkerGroupType.mmMapMarkerGroupTypeResource).AddTextMarker("Bob")
+                o_Map.Activate()
+                Dim b_Flags() As Boolean = Nothing
+                Using o_Answerer As New ModalAnswerer(
+                        Function(o_Form)
+                            Dim o_Config As PowerMarkersMM9.frmConfig = DirectCast(o_Form, PowerMarkersMM9.frmConfig)
+                            If b_Flags IsNot Nothing Then Return DialogResult.Cancel
+                            b_Flags = {o_Config.chkRollupCT.Checked, o_Config.chkIncludeFiltered.Checked, o_Config.chkIgnoreLegends.Checked}
+                            f_BehaviourCombo(o_Form, "Resources").SelectedItem = f_BehaviourToString(enumManagedBehaviour.mgb_Unmanaged)
+                            o_Config.btnOK.PerformClick()
+                            Return DialogResult.None
+                        End Function)
+                    o_Host.Command("Configure").Execute()
+                    Assert.Equal({True, True, False}, b_Flags)
+                    b_Flags = Nothing
+                    o_Host.Command("Configure").Execute()
+                End Using
+                Assert.Equal({True, True, False}, b_Flags)
+            End Using
+        Finally
+            Registry.CurrentUser.DeleteSubKeyTree(T_DefconKey, False)
+            For Each s_Name As String In {"DefconRollupCT", "DefconIncludeFiltered", "DefconIncludeOrphans", "DefconIgnoreLegends"}
+                HostSession.DeleteOption(s_Name)
+            Next
+        End Try
+    End Sub
+
+    ''' <summary>Cancel with edits asks once; Cancel on the question keeps the dialogue open, No then closes it.</summary>
+    <Fact>
+    Public Sub ConfigureCancel_AsksOnce_AndCancelOnTheQuestionKeepsTheDialogueOpen()
+        Using o_Host As New HostSession()
+            Dim i_Questions As Integer = 0
+            Dim b_StayedOpen As Boolean = False
+            Using o_Answerer As New ModalAnswerer(
+                    Function(o_Form)
+                        If TypeOf o_Form IsNot PowerMarkersMM9.frmConfig Then
+                            i_Questions += 1
+                            Return If(i_Questions = 1, DialogResult.Cancel, DialogResult.No)
+                        End If
+                        f_BehaviourCombo(o_Form, "Fill Colors").SelectedItem = f_BehaviourToString(enumManagedBehaviour.mgb_OrderForwards)
+                        ' Clicked from the dialogue's own loop, so that the question gets answered.
+                        o_Form.BeginInvoke(New Action(
+                            Sub()
+                                DirectCast(o_Form, PowerMarkersMM9.frmConfig).btnCancel.PerformClick()
+                                b_StayedOpen = o_Form.Visible
+                                If b_StayedOpen Then DirectCast(o_Form, PowerMarkersMM9.frmConfig).btnCancel.PerformClick()
+                            End Sub))
+                        Return DialogResult.None
+                    End Function)
+                o_Host.Command("Configure").Execute()
+            End Using
+            Assert.True(b_StayedOpen)
+            Assert.Equal(2, i_Questions)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Import_AsksPerOrphanMarker_AddsTheAcceptedOne_AndSumsUp()
         Using o_Host As New HostSession()
