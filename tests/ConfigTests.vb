@@ -14,6 +14,14 @@ Public Class ConfigTests
         Return DirectCast(o_Table.Controls(o_Table.Controls.GetChildIndex(o_Name) + 3), ComboBox)
     End Function
 
+    ''' <summary>Removes the saved default configuration: its behaviours and its four map flags.</summary>
+    Private Shared Sub p_ClearDefaults()
+        Registry.CurrentUser.DeleteSubKeyTree(T_DefconKey, False)
+        For Each s_Name As String In {"DefconRollupCT", "DefconIncludeFiltered", "DefconIncludeOrphans", "DefconIgnoreLegends"}
+            HostSession.DeleteOption(s_Name)
+        Next
+    End Sub
+
     <Fact>
     Public Sub Configure_SetBehaviourAndOK_RenamesGroupWithSuffix()
         Using o_Host As New HostSession()
@@ -32,7 +40,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub SaveAsDefault_IsReadBack_AndManagesAMapWithoutItsOwnConfiguration()
-        Registry.CurrentUser.DeleteSubKeyTree(T_DefconKey, False)
+        p_ClearDefaults()
         Try
             Using o_Host As New HostSession()
                 Using o_Answerer As New ModalAnswerer(
@@ -64,10 +72,7 @@ Public Class ConfigTests
                 Assert.Contains("Bob", o_Parent.Task.Resources)
             End Using
         Finally
-            Registry.CurrentUser.DeleteSubKeyTree(T_DefconKey, False)
-            For Each s_Name As String In {"DefconRollupCT", "DefconIncludeFiltered", "DefconIncludeOrphans", "DefconIgnoreLegends"}
-                HostSession.DeleteOption(s_Name)
-            Next
+            p_ClearDefaults()
         End Try
     End Sub
 
@@ -77,7 +82,7 @@ Public Class ConfigTests
     ''' </summary>
     <Fact>
     Public Sub ConfigureOK_OnAMapFollowingTheDefaults_KeepsItsMapFlags()
-        Registry.CurrentUser.DeleteSubKeyTree(T_DefconKey, False)
+        p_ClearDefaults()
         Try
             Using o_Host As New HostSession()
                 With o_Options
@@ -108,10 +113,7 @@ Public Class ConfigTests
                 Assert.Equal({True, True, False}, b_Flags)
             End Using
         Finally
-            Registry.CurrentUser.DeleteSubKeyTree(T_DefconKey, False)
-            For Each s_Name As String In {"DefconRollupCT", "DefconIncludeFiltered", "DefconIncludeOrphans", "DefconIgnoreLegends"}
-                HostSession.DeleteOption(s_Name)
-            Next
+            p_ClearDefaults()
         End Try
     End Sub
 

@@ -9,6 +9,11 @@ Module Program
     <STAThread>
     Sub Main(a_Args As String())
         System.Windows.Forms.Application.EnableVisualStyles()
+        ' Stands in for Windows, which always keeps the user's documents folder under this value (the
+        ' add-in's log folder); Mono's registry has none until it is written here.
+        Using o_Key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders")
+            If o_Key.GetValue("Personal") Is Nothing Then o_Key.SetValue("Personal", Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments))
+        End Using
         Dim m_App As New MM.Application()
         If a_Args.Length > 0 Then m_App.Documents.Open(IO.Path.GetFullPath(a_Args(0))).Activate()
 

@@ -1,4 +1,0 @@
-Namespace Mindjet.MindManager.Interop
-Partial Public Class Application
-End Class
-End Namespace
