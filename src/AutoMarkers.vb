@@ -539,15 +539,16 @@ Friend Module AutoMarkers
                 End Try
             End If
 
-            ' A field counts as quoted only when the same mark opens and closes it. "'abc" and
-            ' "'abc"" stay unquoted and are lowercased with their quote characters kept.
-            If s_FieldInput.StartsWith(T_AutoDelimiter1) And s_FieldInput.EndsWith(T_AutoDelimiter1) Then
+            ' A field counts as quoted only when the same mark opens and closes it. "'abc",
+            ' "'abc"" and a lone "'" stay unquoted and are lowercased with their quote characters
+            ' kept.
+            If s_FieldInput.Length >= 2 * T_AutoDelimiter1.Length And s_FieldInput.StartsWith(T_AutoDelimiter1) And s_FieldInput.EndsWith(T_AutoDelimiter1) Then
                 ' Removes one delimiter from each end: "'Red Team'" becomes "Red Team".
                 s_FieldInput = s_FieldInput.Substring(T_AutoDelimiter1.Length, _
                                         s_FieldInput.Length - 2 * T_AutoDelimiter1.Length)
                 v_ConditionFields(i_FIeldCount).b_IsQuoted = True
 
-            ElseIf s_FieldInput.StartsWith(T_AutoDelimiter2) And s_FieldInput.EndsWith(T_AutoDelimiter2) Then
+            ElseIf s_FieldInput.Length >= 2 * T_AutoDelimiter2.Length And s_FieldInput.StartsWith(T_AutoDelimiter2) And s_FieldInput.EndsWith(T_AutoDelimiter2) Then
                 s_FieldInput = s_FieldInput.Substring(T_AutoDelimiter2.Length, _
                                         s_FieldInput.Length - 2 * T_AutoDelimiter2.Length)
                 v_ConditionFields(i_FIeldCount).b_IsQuoted = True
@@ -680,6 +681,7 @@ Friend Module AutoMarkers
                 Case T_amk_FontColor, T_amk_FontColor2
                     f_TextToEnum = enumAutoMarkerKeyword.amk_FontColor
 
+                ' "ft" is taken by the floating-topic case above; the date rules read that as future.
                 Case T_amk_Future, "ft"
                     f_TextToEnum = enumAutoMarkerKeyword.amk_Future
 
@@ -1194,7 +1196,7 @@ Friend Module AutoMarkers
                                                 End Select
 
                                             ' Same as past, using the Future tests.
-                                            Case enumAutoMarkerKeyword.amk_Future
+                                            Case enumAutoMarkerKeyword.amk_Future, enumAutoMarkerKeyword.amk_FloatingTopic
 
                                                 Select Case v_ConditionFields(3).e_Keyword
 
@@ -1423,7 +1425,7 @@ Friend Module AutoMarkers
 
                                                 End Select
 
-                                            Case enumAutoMarkerKeyword.amk_Future
+                                            Case enumAutoMarkerKeyword.amk_Future, enumAutoMarkerKeyword.amk_FloatingTopic
 
                                                 Select Case v_ConditionFields(3).e_Keyword
 
@@ -1655,7 +1657,7 @@ Friend Module AutoMarkers
                                                         If Not b_Result Then If o.HasTaskStartDate Then b_Result = o_Calendar.IsPast(o.StartDate)
                                                 End Select
 
-                                            Case enumAutoMarkerKeyword.amk_Future
+                                            Case enumAutoMarkerKeyword.amk_Future, enumAutoMarkerKeyword.amk_FloatingTopic
 
                                                 Select Case v_ConditionFields(3).e_Keyword
 
@@ -1916,7 +1918,7 @@ Friend Module AutoMarkers
                                                         If o_Calendar.IsPast(o.DueDate) Then b_Result = o_Calendar.IsPast(o.StartDate)
                                                 End Select
 
-                                            Case enumAutoMarkerKeyword.amk_Future
+                                            Case enumAutoMarkerKeyword.amk_Future, enumAutoMarkerKeyword.amk_FloatingTopic
                                                 Select Case v_ConditionFields(3).e_Keyword
 
                                                     Case enumAutoMarkerKeyword.amk_Day
@@ -2104,7 +2106,7 @@ Friend Module AutoMarkers
                                         b_Result = o_Calendar.IsPast(o.StartDate)
                                 End Select
 
-                            Case enumAutoMarkerKeyword.amk_Future
+                            Case enumAutoMarkerKeyword.amk_Future, enumAutoMarkerKeyword.amk_FloatingTopic
                                 Select Case v_ConditionFields(2).e_Keyword
 
                                     Case enumAutoMarkerKeyword.amk_Day
@@ -2252,7 +2254,7 @@ Friend Module AutoMarkers
                                         b_Result = o_Calendar.IsPast(o.DueDate)
                                 End Select
 
-                            Case enumAutoMarkerKeyword.amk_Future
+                            Case enumAutoMarkerKeyword.amk_Future, enumAutoMarkerKeyword.amk_FloatingTopic
                                 Select Case v_ConditionFields(2).e_Keyword
 
                                     Case enumAutoMarkerKeyword.amk_Day
@@ -2413,7 +2415,7 @@ Friend Module AutoMarkers
                                         If Not b_Result Then If o.HasStartDate Then b_Result = o_Calendar.IsPast(o.StartDate)
                                 End Select
 
-                            Case enumAutoMarkerKeyword.amk_Future
+                            Case enumAutoMarkerKeyword.amk_Future, enumAutoMarkerKeyword.amk_FloatingTopic
 
                                 Select Case v_ConditionFields(2).e_Keyword
 
@@ -2631,7 +2633,7 @@ Friend Module AutoMarkers
 
                                 End Select
 
-                            Case enumAutoMarkerKeyword.amk_Future
+                            Case enumAutoMarkerKeyword.amk_Future, enumAutoMarkerKeyword.amk_FloatingTopic
 
                                 Select Case v_ConditionFields(2).e_Keyword
 

@@ -233,9 +233,12 @@ Partial Module Commons
       Dim i_Value As Integer
       Dim rk_Options As RegistryKey = f_OpenOptionsRegKey(s_Keyname)
       If Not rk_Options Is Nothing Then
-         i_Value = CInt(rk_Options.GetValue(s_ValueName, IIf(b_Default, 1, 0)))
-         b_Value = (Not (i_Value = 0))
-         rk_Options.Close()
+         Try
+            i_Value = CInt(rk_Options.GetValue(s_ValueName, IIf(b_Default, 1, 0)))
+            b_Value = (Not (i_Value = 0))
+         Finally
+            rk_Options.Close()
+         End Try
          rk_Options = Nothing
       End If
       Return b_Value
@@ -243,17 +246,18 @@ Partial Module Commons
    Friend Sub p_WriteBooleanOption(ByVal s_ValueName As String, ByVal b_Value As Boolean, _
          Optional ByVal s_Keyname As String = "")
 
-      Dim rk_Options As RegistryKey
+      Dim rk_Options As RegistryKey = Nothing
       Try
 
          rk_Options = f_OpenOptionsRegKey(s_Keyname)
          rk_Options.SetValue(s_ValueName, IIf(b_Value, 1, 0), RegistryValueKind.DWord)
-         rk_Options.Close()
 
       Catch ex As System.Exception
 
          Call Utilities.p_HandleError("While reading HKCU", s_ValueName, ex)
 
+      Finally
+         If rk_Options IsNot Nothing Then rk_Options.Close()
       End Try
       rk_Options = Nothing
    End Sub
@@ -270,11 +274,14 @@ Partial Module Commons
       Dim i_Value As Integer = i_Default
       Dim rk_Options As RegistryKey = f_OpenOptionsRegKey(s_Keyname)
       If Not rk_Options Is Nothing Then
-         i_Value = CInt(rk_Options.GetValue(s_ValueName, i_Default))
-         If i_Max >= i_Min Then
-            i_Value = CInt(f_ApplyLimits(i_Value, i_Min, i_Max))
-         End If
-         rk_Options.Close()
+         Try
+            i_Value = CInt(rk_Options.GetValue(s_ValueName, i_Default))
+            If i_Max >= i_Min Then
+               i_Value = CInt(f_ApplyLimits(i_Value, i_Min, i_Max))
+            End If
+         Finally
+            rk_Options.Close()
+         End Try
          rk_Options = Nothing
       End If
       Return i_Value
@@ -282,17 +289,18 @@ Partial Module Commons
    Friend Sub p_WriteIntegerOption(ByVal s_ValueName As String, ByVal i_Value As Integer, _
          Optional ByVal s_Keyname As String = "")
 
-      Dim rk_Options As RegistryKey
+      Dim rk_Options As RegistryKey = Nothing
       Try
 
          rk_Options = f_OpenOptionsRegKey(s_Keyname)
          rk_Options.SetValue(s_ValueName, i_Value, RegistryValueKind.DWord)
-         rk_Options.Close()
 
       Catch ex As System.Exception
 
          Call Utilities.p_HandleError("While writing HKCU", s_ValueName, ex)
 
+      Finally
+         If rk_Options IsNot Nothing Then rk_Options.Close()
       End Try
       rk_Options = Nothing
    End Sub
@@ -314,17 +322,18 @@ Partial Module Commons
    Friend Sub p_WriteStringOption(ByVal s_ValueName As String, ByVal s_Value As String, _
          Optional ByVal s_Keyname As String = "")
 
-      Dim rk_Options As RegistryKey
+      Dim rk_Options As RegistryKey = Nothing
       Try
 
          rk_Options = f_OpenOptionsRegKey(s_Keyname)
          rk_Options.SetValue(s_ValueName, s_Value, RegistryValueKind.String)
-         rk_Options.Close()
 
       Catch ex As System.Exception
 
          Call Utilities.p_HandleError("While writing HKCU", s_ValueName, ex)
 
+      Finally
+         If rk_Options IsNot Nothing Then rk_Options.Close()
       End Try
       rk_Options = Nothing
    End Sub

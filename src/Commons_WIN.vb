@@ -12,16 +12,16 @@ Partial Module Commons
       os = Nothing
    End Function
    ''' <summary>
-   ''' Computed once and cached. CodeBase is a URI whose path is escaped (a space becomes %20), so
-   ''' it is unescaped before taking the directory. The result ends with a separator, so a file name
-   ''' can be appended directly.
+   ''' Computed once and cached. CodeBase is a URI whose path is escaped (a space becomes %20);
+   ''' LocalPath unescapes it and keeps the server of a network share. The result ends with a
+   ''' separator, so a file name can be appended directly.
    ''' </summary>
    Friend Function f_GetAssemblyPath() As String
       If s_AssemblyPath.Length = 0 Then
          '??????? May use Uri as a more robust way to access the location of this assembly in the context of deployment.
          ' Codebase may return a useless location
          Dim u As Uri = New Uri(System.Reflection.Assembly.GetExecutingAssembly.CodeBase())
-         s_AssemblyPath = System.IO.Path.GetDirectoryName(Uri.UnescapeDataString(u.AbsolutePath)) & Path.DirectorySeparatorChar
+         s_AssemblyPath = System.IO.Path.GetDirectoryName(u.LocalPath) & Path.DirectorySeparatorChar
          u = Nothing
       End If
       Return s_AssemblyPath
@@ -96,6 +96,7 @@ Partial Module Commons
          Threading.Thread.Sleep(250) '??????? + late documentation created by mm9
 
       End With
+      o_Process.Dispose()
       o_Process = Nothing
    End Sub
 
@@ -123,6 +124,7 @@ Partial Module Commons
          .Start()
          Threading.Thread.Sleep(250) '??????? + late documentation created by mm9
       End With
+      o_Process.Dispose()
       o_Process = Nothing
    End Sub
 

@@ -183,18 +183,18 @@ Module Events
     End Sub
 
     ''' <summary>
-    ''' Acts on the topic events, the same as p_SuspendTopicEvents. Pass the same variable to the
-    ''' matching restore.
+    ''' Acts on the document activated and closing events. Pass the same variable to the matching
+    ''' restore.
     ''' </summary>
     Friend Sub p_SuspendDocumentEvents(ByRef b_Events As Boolean)
 
-        b_Events = f_EnableTopicEvents(False)
+        b_Events = f_EnableDocumentEvents(False)
 
     End Sub
 
     Friend Sub p_RestoreDocumentEvents(ByRef b_Events As Boolean)
 
-        f_EnableTopicEvents(b_Events)
+        f_EnableDocumentEvents(b_Events)
 
     End Sub
 

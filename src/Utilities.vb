@@ -447,12 +447,16 @@ Friend Module Utilities
 
         'Report what version of .Net THIS program was compiled for, and what version is actually running
         p_Trace(e_TraceLevel, "Microsoft .Net Framework v%v% requested by manifest".Replace("%v%", GetExecutingAssembly.ImageRuntimeVersion), False)
-        ' The detectors share m_RegKey by reference, and each one assigns it. The key it holds
-        ' after the last call is closed below.
+        ' The detectors share m_RegKey by reference, and each one assigns it. The key each one
+        ' leaves is closed before the next, and the last one below.
         p_Trace(e_TraceLevel, f_DetectDotNet10(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"), False)
+        If m_RegKey IsNot Nothing Then m_RegKey.Close()
         p_Trace(e_TraceLevel, f_DetectDotNet11(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"), False)
+        If m_RegKey IsNot Nothing Then m_RegKey.Close()
         p_Trace(e_TraceLevel, f_DetectDotNet20(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"), False)
+        If m_RegKey IsNot Nothing Then m_RegKey.Close()
         p_Trace(e_TraceLevel, f_DetectDotNet30(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"), False)
+        If m_RegKey IsNot Nothing Then m_RegKey.Close()
         p_Trace(e_TraceLevel, f_DetectDotNet35(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"), False)
 
         If Not m_RegKey Is Nothing Then
@@ -557,9 +561,11 @@ Friend Module Utilities
             If Not o_RegKey Is Nothing Then
                 If CInt(o_RegKey.GetValue("Install")) = 1 Then
                     'Read the specific version from the user agent 'Post Platform' key
+                    o_RegKey.Close()
                     o_RegKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Internet Settings\5.0\User Agent\Post Platform", False)
                     If Not o_RegKey Is Nothing Then
-                        s_Version = o_RegKey.GetValue("Version").ToString
+                        ' Without a Version value the framework is still found, as plain 3.5.
+                        s_Version = o_RegKey.GetValue("Version", s_Version).ToString
                         b_Found = True
                     End If
                 End If
@@ -638,16 +644,19 @@ Friend Module Utilities
             s_DefaultMsg = ""
             s_Message = "%1% messages read from " & s_Path
             ' The third argument lets a byte order mark in the file override UTF-7. Read
-            ' errors are not caught here and reach the caller.
+            ' errors are not caught here and reach the caller, after the file is closed.
             m_Stream = New StreamReader(s_Path, Encoding.UTF7, True)
-            s_Read = m_Stream.ReadLine
-            Do While Not s_Read Is Nothing
-                ' f_ParseMessage returns 1 for each accepted line. A duplicated message number
-                ' is therefore counted twice, and its later line wins.
-                i_Messages += f_ParseMessage(s_Read)
+            Try
                 s_Read = m_Stream.ReadLine
-            Loop
-            m_Stream.Close()
+                Do While Not s_Read Is Nothing
+                    ' f_ParseMessage returns 1 for each accepted line. A duplicated message number
+                    ' is therefore counted twice, and its later line wins.
+                    i_Messages += f_ParseMessage(s_Read)
+                    s_Read = m_Stream.ReadLine
+                Loop
+            Finally
+                m_Stream.Close()
+            End Try
             m_Stream = Nothing
             s_Message = s_Message.Replace("%1%", CStr(i_Messages))
         End If
@@ -780,9 +789,11 @@ Friend Module Utilities
             Dim i_Code As Integer
             Dim s_Code As String
             Dim s_First As String
-            ' The For bound is evaluated once, from the length before any replacement. It
-            ' leaves room for the two characters read after each percent sign.
+            ' The For bound is evaluated once, from the length before any replacement, so the
+            ' loop stops early once replacements have left no room for a percent sign and the
+            ' two characters read after it.
             For i_Code = 0 To s_Msg.Length - ("%".Length + 2)
+                If i_Code > s_Msg.Length - ("%".Length + 2) Then Exit For
                 s_First = s_Msg.Substring(i_Code, "%".Length)
                 If s_First = "%" Then
                     s_Code = s_Msg.Substring(i_Code + "%".Length, 2)
@@ -1500,10 +1511,10 @@ Friend Module Utilities
 #End Region
 
 #Region "Active Documents"
-    Public Declare Function SetFocus Lib "user32" (ByVal hwnd As Long) As Long 'Bring main window into focus
+    Public Declare Function SetFocus Lib "user32" (ByVal hwnd As IntPtr) As IntPtr 'Bring main window into focus
     Friend Sub p_ReselectActiveDocument() 'Bring the active document screen to the top
         ' Does nothing when no document is open.
-        If f_IsDocumentActive() Then SetFocus(m_MindManager.ActiveDocument.Window.hWnd)
+        If f_IsDocumentActive() Then SetFocus(New IntPtr(m_MindManager.ActiveDocument.Window.hWnd))
     End Sub 'p_ReselectActiveDocument
     Friend Function f_IsDocumentActive() As Boolean 'Is there an active open doc?
         Dim b_Return As Boolean

@@ -189,9 +189,9 @@ Friend Class clsCustomIcon
           ' separators removed, so it still cannot create a subfolder.
           Utilities.m_MindManager.Utilities.Base64ToBinary(b_Byte, i_Byte, s__PrimarySig)
 
-          ' Bytes are emitted from the last to the first, and Hex gives no padding. For bytes
-          ' 0A,00,1F with a count of 3, the result is "1F" then "1F0" then "1F0A". Zero bytes are
-          ' skipped only until the first digit is written, and never at index 0.
+          ' Bytes are emitted from the last to the first, each padded to two digits but the first.
+          ' For bytes 0A,00,1F with a count of 3, the result is "1F" then "1F00" then "1F000A".
+          ' Zero bytes are skipped only until the first digit is written, and never at index 0.
           Do While i_Byte > 0
 
             'Calculate the index of the byte to output (one based on the previous count)
@@ -203,7 +203,7 @@ Friend Class clsCustomIcon
             If Not s__CleanSig.Length > 0 And b_Byte(i_Byte) = 0 And i_Byte > 0 Then Continue Do
 
             'Convert this byte to hex and add it to the string buffer
-            s__CleanSig = s__CleanSig & Hex(b_Byte(i_Byte))
+            s__CleanSig = s__CleanSig & If(s__CleanSig.Length > 0, Hex(b_Byte(i_Byte)).PadLeft(2, "0"c), Hex(b_Byte(i_Byte)))
 
           Loop
 
@@ -211,7 +211,7 @@ Friend Class clsCustomIcon
 
           'Should never go there
           'Try using the primary sig as is
-          s__CleanSig = s__PrimarySig.Replace(System.IO.Path.DirectorySeparatorChar, "")
+          s__CleanSig = s__PrimarySig.Replace(System.IO.Path.DirectorySeparatorChar, "").Replace(System.IO.Path.AltDirectorySeparatorChar, "")
 
         End Try 'Convert signature using the Utilities Object Model
 

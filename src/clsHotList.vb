@@ -103,14 +103,14 @@ Friend Class clsHotList
     Dim i_Index As Integer    'Loop index to go over all the items in my HotList
 
 
-    'Loop through all my HotList items and orphan empty ones
+    'Loop through all my HotList items and orphan the live ones
     For i_Index = 0 To i__Count - 1
-      ' An empty (Removed) item becomes Removing here. A Render before EndUpdate then asks the map
-      ' to remove its node, and EndUpdate returns any still Removing to Removed.
-      If o__HotListItems(i_Index).IsEmpty Then
+      ' A live item becomes Removing here. Add reloads those still found; a Render before
+      ' EndUpdate asks the map to remove the node of any other, and EndUpdate empties the rest.
+      If Not o__HotListItems(i_Index).IsEmpty Then
         o__HotListItems(i_Index).Orphan()
       End If
-    Next i_Index 'Loop through all my HotList items and orphan empty ones
+    Next i_Index 'Loop through all my HotList items and orphan the live ones
 
   End Sub 'BeginUpdate
 

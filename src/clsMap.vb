@@ -105,11 +105,11 @@ Friend Class clsMap
     If o__TreeView IsNot Nothing Then
 
       Try
-        o__TreeView.Parent.Controls.Remove(o__TreeView)
+        ' A tree view that was never placed on a form has no parent to leave.
+        If o__TreeView.Parent IsNot Nothing Then o__TreeView.Parent.Controls.Remove(o__TreeView)
         o__TreeView.ImageList.Dispose()
         o__TreeView.Dispose()
       Catch ex As Exception
-        ' This throws an error if the form was never displayed.
       End Try
       ' These references are cleared outside the Try, so they are dropped even when the removal
       ' above failed.
@@ -273,18 +273,24 @@ Friend Class clsMap
                   ' dates from being written below.
                   p_HandleError("While setting topic date to " & o_Calendar.NullDate.ToString & " during MM9 template load", ex.Message, ex)
                 End Try
-                If o_TopicWrap.HasStartDate Then
-                  ' The shift keeps each date's whole-day offset from the stored backdate. A start
-                  ' date 14 days after the backdate becomes the baseline plus 14 days, and one 3
-                  ' days before it becomes the baseline minus 3. Any time of day beyond a whole
-                  ' day is dropped by .Days.
-                  f_WriteTaskStartDate(o_Topic.Task, dt_Baseline.AddDays(o_TopicWrap.StartDate.Subtract(dt_Backdate).Days))
-                End If
-                If o_TopicWrap.HasDueDate Then
-                  ' The due date is shifted by its own offset, so a task spanning 5 days keeps
-                  ' spanning 5 days after the move.
-                  f_WriteTaskDueDate(o_Topic.Task, dt_Baseline.AddDays(o_TopicWrap.DueDate.Subtract(dt_Backdate).Days))
-                End If
+                Try
+                  If o_TopicWrap.HasStartDate Then
+                    ' The shift keeps each date's whole-day offset from the stored backdate. A start
+                    ' date 14 days after the backdate becomes the baseline plus 14 days, and one 3
+                    ' days before it becomes the baseline minus 3. Any time of day beyond a whole
+                    ' day is dropped by .Days.
+                    f_WriteTaskStartDate(o_Topic.Task, dt_Baseline.AddDays(o_TopicWrap.StartDate.Subtract(dt_Backdate).Days))
+                  End If
+                  If o_TopicWrap.HasDueDate Then
+                    ' The due date is shifted by its own offset, so a task spanning 5 days keeps
+                    ' spanning 5 days after the move.
+                    f_WriteTaskDueDate(o_Topic.Task, dt_Baseline.AddDays(o_TopicWrap.DueDate.Subtract(dt_Backdate).Days))
+                  End If
+                Catch ex As Exception
+                  ' A failure on one topic is logged and the others are still moved, so the
+                  ' attributes below are purged and the map is not shifted twice.
+                  p_HandleError("While shifting topic dates to the baseline during MM9 template load", ex.Message, ex)
+                End Try
               End If
             Next
 
@@ -1751,6 +1757,7 @@ Friend Class clsMap
     Dim b_Selected As Boolean
     Dim b_OneSelected As Boolean
     Dim b_ToggleIsOn As Boolean
+    Dim b_FirstTopic As Boolean = True
     Dim i As Integer
 
     o_TopicWrap = Nothing
@@ -1771,9 +1778,10 @@ Friend Class clsMap
         ' When every topic agrees, the marker is toggled: all marked means all cleared, and none
         ' marked means all set. A mixed selection has the marker set on every topic, so two of
         ' three marked leaves all three marked.
-        If i = 1 Then
+        If b_FirstTopic Then
           ' Reset everything if we change direction on reverse order of Action
           b_OneSelected = b_Selected
+          b_FirstTopic = False
         Else
           If b_OneSelected <> b_Selected Then
             b_ToggleIsOn = False

@@ -708,8 +708,8 @@ Friend Class clsMapMarkerSet
     End Function
 
     ''' <summary>
-    ''' Runs steps with progress reporting until finished or aborted. Only sms_1_UpdateHotList or an
-    ''' abort in sms_3_UpdateTopic ends the loop.
+    ''' Runs steps with progress reporting until finished or aborted. sms_1_UpdateHotList, an abort
+    ''' in sms_3_UpdateTopic, or a run already parked at sms_1_None ends the loop.
     ''' </summary>
     Private Sub p_UpdateTransaction(ByVal m_Document As Mindjet.MindManager.Interop.Document) Handles m_UpdateTransaction.Fire
         Do
@@ -1150,8 +1150,13 @@ Friend Class clsMapMarkerSet
                     o_SetStack.Pop()
                 End If
 
-            ' Only this state sets swp_Finished, which ends the loop in p_UpdateTransaction. It
-            ' also clears the legend flag, so the next run skips legends unless asked again.
+            ' A run that has finished or aborted stays parked here and reports how it ended, so
+            ' that a ToFinish call after it ends the loop in p_UpdateTransaction.
+            Case enumSetMarkerStep.sms_1_None
+                e__UpdateProgress = IIf(e_Continue = enumExtendedBoolean.exb_False, enumStepwiseProgress.swp_Aborted, enumStepwiseProgress.swp_Finished)
+
+            ' This state sets swp_Finished for a run that has just ended. It also clears the
+            ' legend flag, so the next run skips legends unless asked again.
             Case enumSetMarkerStep.sms_1_UpdateHotList
                 ' Plain update of the current hotlist
                 Debug.Print( "STEP - sms_1_UpdateHotList" )
@@ -1512,7 +1517,7 @@ Friend Class clsMapMarkerSet
             For o_Type = 0 To o__Groups(o_Group).Count - 1
                 For m_Group = 0 To i__Groups - 1
                     For m_Type = 0 To o__Groups(m_Group).Count - 1
-                        If Not (o_Type = m_Type) And Not (o_Group = m_Group) Then
+                        If Not (o_Type = m_Type And o_Group = m_Group) Then
                             If o__Groups(o_Group).Marker(o_Type).Signature(True) = o__Groups(m_Group).Marker(m_Type).Signature(True) Then
                                 b_Bad = True
                                 s_Result &= f_Format("%n%Duplicate marker signature %1% at G%2%/M%3% and G%4%/M%5%", _

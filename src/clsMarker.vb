@@ -425,7 +425,8 @@ Friend Class clsMarker
         ' A catch-all has no colour to write, so nothing is applied.
         If b__IsCatchall Then Exit Sub
         ' Events are suspended around the write, and the previous state is restored afterwards.
-        ' Because the Try absorbs every exception, the restore always runs.
+        ' Because the Try catches every exception, and traces it as an error, the restore always
+        ' runs.
         If b_SuspendEvents Then p_SuspendTopicEvents(b_EventsState)
         Try
             Select Case e__Type
@@ -465,6 +466,7 @@ Friend Class clsMarker
             End Select
 
         Catch ex As Exception
+            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, "Error while setting marker " & f_Quote(s__Label, "") & ": " & ex.Message, False)
         End Try
         If b_SuspendEvents Then p_RestoreTopicEvents(b_EventsState)
 

@@ -558,10 +558,12 @@ Friend Class clsMarkerGroup
                     e_Continue = enumExtendedBoolean.exb_True
                 End If
             End If
-            ' Once permission stands, the entry at i_MarkerIndex in the current list is set to
-            ' -9999, the same "no marker" value used throughout this class.
+            ' Once permission stands, the entry holding i_MarkerIndex in the current list is set
+            ' to -9999, the same "no marker" value used throughout this class.
             If e_Continue <> enumExtendedBoolean.exb_False Then
-                o_Current(i__Index)(i_MarkerIndex) = -9999
+                For i_Entry As Integer = 0 To o_Current(i__Index).Count - 1
+                    If o_Current(i__Index)(i_Entry) = i_MarkerIndex Then o_Current(i__Index)(i_Entry) = -9999
+                Next
             End If
         End If
         ' The result depends only on e_Continue and is True unless the user cancelled at some

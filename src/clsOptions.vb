@@ -36,7 +36,7 @@ Friend Class clsOptions
         End If
         ' The pane was registered with the form's window handle, so it is removed from the host
         ' before the form is disposed.
-        m__OptionPane.Delete()
+        If m__OptionPane IsNot Nothing Then m__OptionPane.Delete()
         m__OptionPane = Nothing
         o__frmOptions.Dispose()
         o__frmOptions = Nothing
@@ -561,9 +561,9 @@ Friend Class clsOptions
     Private Sub p_OptionPane_Submit(ByVal m_OptionPane As OptionPane) Handles m__OptionPane.Submit
         Dim b__RibbonChanged As Boolean = False
         With o__frmOptions
-            ' While the splash is forced, the box shows checked and is disabled, so submitting
-            ' stores True as the user's preference.
-            ShowSplash = .chkShowSplash.Checked
+            ' While the splash is forced, the box shows checked and is disabled, so the user's own
+            ' preference is kept as it was.
+            If .chkShowSplash.Enabled Then ShowSplash = .chkShowSplash.Checked
             WarnBeforeOverwrite = .chkWarnBeforeOverwrite.Checked
             CompatibilityWarnings = .chkCompatibilityWarnings.Checked
             FocusWhenSelecting = .chkFocusWhenSelecting.Checked

@@ -350,8 +350,9 @@ Friend Class clsPerUserInit
     '
   End Function
   ''' <summary>
-  ''' Handles eight library folders in a fixed order. Or evaluates both operands, so every folder is
-  ''' processed even after one of them fails. The count summary is logged only when installing.
+  ''' Handles eight library folders in a fixed order. And evaluates both operands, so every folder
+  ''' is processed even after one of them fails, and one failure makes the whole package fail. The
+  ''' count summary is logged only when installing.
   ''' </summary>
   Private Function f_PUI_ResourcePackage(ByVal b_Installing As Boolean) As Boolean
     '----------------------------------------------------------------------------
@@ -373,21 +374,21 @@ Friend Class clsPerUserInit
       '  Work out what's going where
       '-------------------------------------------------------------------------
       '
-      b_Complete = b_Complete Or f_CopyToLibrary(
+      b_Complete = b_Complete And f_CopyToLibrary(
                    CType(6, MmDirectory), b_Installing)
-      b_Complete = b_Complete Or f_CopyToLibrary(
+      b_Complete = b_Complete And f_CopyToLibrary(
                    CType(7, MmDirectory), b_Installing)
-      b_Complete = b_Complete Or f_CopyToLibrary(
+      b_Complete = b_Complete And f_CopyToLibrary(
                    CType(5, MmDirectory), b_Installing)
-      b_Complete = b_Complete Or f_CopyToLibrary(
+      b_Complete = b_Complete And f_CopyToLibrary(
                    CType(11, MmDirectory), b_Installing)
-      b_Complete = b_Complete Or f_CopyToLibrary(
+      b_Complete = b_Complete And f_CopyToLibrary(
                    CType(9, MmDirectory), b_Installing)
-      b_Complete = b_Complete Or f_CopyToLibrary(
+      b_Complete = b_Complete And f_CopyToLibrary(
                    CType(8, MmDirectory), b_Installing)
-      b_Complete = b_Complete Or f_CopyToLibrary(
+      b_Complete = b_Complete And f_CopyToLibrary(
                    CType(10, MmDirectory), b_Installing)
-      b_Complete = b_Complete Or f_CopyToLibrary(
+      b_Complete = b_Complete And f_CopyToLibrary(
                    CType(4, MmDirectory), b_Installing)
       '
       If b_Installing Then
@@ -413,15 +414,15 @@ Friend Class clsPerUserInit
   End Function
   ''' <summary>
   ''' Installing needs both a source and a destination folder, while uninstalling needs only the
-  ''' destination. Returns False when a folder is missing, the user declines deletion, or an
-  ''' exception occurs.
+  ''' destination; a missing folder leaves nothing to do. Returns False when the copy or the
+  ''' deletion fails, the user declines deletion, or an exception occurs.
   ''' </summary>
   Private Function f_CopyToLibrary(ByVal e_MmDirectory As MmDirectory, ByVal _
                                    b_Installing As Boolean) As Boolean
     '--------------------------------------------------------------------------
     '  Copy package subdirectory to destination library directory
     '--------------------------------------------------------------------------
-    Dim b_OK As Boolean = False
+    Dim b_OK As Boolean = True
     Dim s_SourceSubDir As String
     Dim s_DestinationSubDir As String
     '
@@ -642,8 +643,8 @@ Friend Class clsPerUserInit
     '
   End Function
   ''' <summary>
-  ''' Returns True only when the folder existed and was actually deleted. A missing folder or a "No"
-  ''' answer returns False. Delete(True) removes all contents.
+  ''' Returns True when the folder was deleted or was not there. A "No" answer or a failed
+  ''' deletion returns False. Delete(True) removes all contents.
   ''' </summary>
   Private Function f_DeleteDirectory(ByVal s_Path As String, ByVal b_AskPermission As Boolean) As Boolean
     '--------------------------------------------------------------------------
@@ -651,7 +652,7 @@ Friend Class clsPerUserInit
     '--------------------------------------------------------------------------
     Dim o_Info As DirectoryInfo = New DirectoryInfo(s_Path)
     Dim b_DeleteOK As Boolean = True
-    Dim b_DeleteDone As Boolean = False
+    Dim b_DeleteDone As Boolean = Not o_Info.Exists
     '
     If o_Info.Exists = True Then
       '
@@ -905,6 +906,8 @@ Friend Class clsPerUserInit
         b_Complete = False
       Finally
         '
+        If o_MapFavoritesKey IsNot Nothing Then o_MapFavoritesKey.Close()
+        If o_MapFavoriteKey IsNot Nothing Then o_MapFavoriteKey.Close()
         o_MapFavoritesKey = Nothing
         o_MapFavoriteKey = Nothing
         o_DestinationDir = Nothing
@@ -944,8 +947,10 @@ Friend Class clsPerUserInit
       If String.Compare(o_FavoriteKey.GetValue(T_MapFavPathValueName, _
                         "").ToString, s_TemplatePath, True) = 0 Then
         s_FavoriteKeyName = s_KeyName
+        o_FavoriteKey.Close()
         Exit For
       End If
+      o_FavoriteKey.Close()
       '
     Next
     o_FavoriteKey = Nothing

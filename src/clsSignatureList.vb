@@ -312,20 +312,21 @@ Friend Class clsSignatureList
             '---  Nope, new marker siglist agrees with the existing one
         Else
             '---  Yes, make it updated
-            s__TopicSig = s_TopicSig
             ' Suspend and restore are paired through b_FlagTopicEvent, and restore runs even when
-            ' the write fails because the Try swallows the error.
+            ' the write fails because the Try swallows the error. The stored string follows only a
+            ' write that succeeded, so a failed one is tried again by the next Save.
             Events.p_SuspendTopicEvents(b_FlagTopicEvent)
             Try
                 ' An empty list deletes the attribute, which Reload treats the same as an empty
                 ' value.
-                If s__TopicSig.Length > 0 Then
+                If s_TopicSig.Length > 0 Then
                     '---  Create/update the attribute
-                    m__Topic.Attributes("PowerMarkers").SetAttributeValue("SignatureList", s__TopicSig)
+                    m__Topic.Attributes("PowerMarkers").SetAttributeValue("SignatureList", s_TopicSig)
                 Else
                     '---  Delete the attribute
                     m__Topic.Attributes("PowerMarkers").DeleteAttribute("SignatureList")
                 End If
+                s__TopicSig = s_TopicSig
             Catch ex As Exception
                 '---  whatever
             End Try
@@ -358,7 +359,7 @@ Friend Class clsSignatureList
         End If
 
         '---  Done
-        Return Commons.f_Format(s_Format1, s_Prefix, Commons.f_Quote(Utilities.f_CleanTopicText(m__Topic.Text), ""), i__Count.ToString, s_Lead, "%5%", "%6%", "%7%", "%8%", "%9%")
+        Return Commons.f_Format(s_Format1, s_Prefix, Commons.f_Quote(If(m__Topic Is Nothing, "", Utilities.f_CleanTopicText(m__Topic.Text)), ""), i__Count.ToString, s_Lead, "%5%", "%6%", "%7%", "%8%", "%9%")
 
     End Function
 #End Region

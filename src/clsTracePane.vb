@@ -118,7 +118,8 @@ Friend Class clsTracePane
           ' check.
           f_AddLine(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(266, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
         End If
-        b__Activated = True
+        ' False when the pane could not be made, so the next activation tries again.
+        b__Activated = Value
       Else
         'deactivation
 

@@ -117,9 +117,11 @@ Friend Class frmImportMarker
                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon
                 lblIconCaption.Text = Utilities.f_GetMessage(319, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
                 Dim e_IconType As Mindjet.MindManager.Interop.MmIconType = o_ImportMarker.e__IconType
-                ' Only system icons set an image here, using s__Value as the resource name.
+                ' Only system icons show an image here, using s__Value as the resource name.
                 If e_IconType = Mindjet.MindManager.Interop.MmIconType.mmIconTypeSystemIcon Then
                     p_SetImage(o_ImportMarker.s__Value)
+                Else
+                    p_SetImage("")
                 End If
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeLineColor
                 lblIconCaption.Text = Utilities.f_GetMessage(320, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
@@ -162,12 +164,14 @@ Friend Class frmImportMarker
     Private Sub p_SetSwatch(ByVal s_ImageName As String, ByVal i_ARGBValue As Integer)
         Try
             ' The swatch is tinted on a new bitmap held in o__IconBitMap, so that Destroy can
-            ' dispose of it later.
+            ' dispose of it later. The previous one is disposed once it is no longer shown.
+            Dim o_OldBitMap As System.Drawing.Bitmap = o__IconBitMap
             o__IconBitMap = New System.Drawing.Bitmap(CType(My.Resources.ResourceManager.GetObject(Utilities.f_CleanImageName(s_ImageName)), System.Drawing.Bitmap))
             ' If tinting fails, the previous image is kept, but the picture is still made visible.
             If Utilities.f_ModifyBitmap(o__IconBitMap, i_ARGBValue) Then
                 picIcon.Image = o__IconBitMap
             End If
+            If o_OldBitMap IsNot Nothing AndAlso o_OldBitMap IsNot picIcon.Image Then o_OldBitMap.Dispose()
             picIcon.Visible = True
         Catch ex As Exception
             Utilities.p_HandleError("While in p_SetSwatch()", "", ex)
