@@ -34,6 +34,46 @@ Public Class HotListTests
         End Using
     End Sub
 
+    ''' <summary>An update cycle keeps the items found again and empties those no longer found.</summary>
+    <Fact>
+    Public Sub UpdateCycle_RemovesItemsNotFoundAgain()
+        Using o_Host As New HostSession()
+            HotListModule.f_ActivePane(o_Host)
+            Dim o_HotList As PowerMarkersMM9.clsHotList = PowerMarkersMM9.Utilities.o_Maps.ActiveMap.HotList
+            Dim o_Item As PowerMarkersMM9.clsHotListItem = Nothing
+            ' Group 0 is "Priority +", marker 2 "Priority 3": API and Database.
+            Assert.True(o_HotList.Contains(o_Item, False, 0, 2, o_Host.Topic("API")))
+
+            o_HotList.BeginUpdate()
+            o_HotList.Add(0, 2, o_Host.Topic("Database"))
+            o_HotList.EndUpdate()
+
+            Assert.True(o_HotList.Contains(o_Item, True, 0, 2, o_Host.Topic("Database")))
+            Assert.False(o_HotList.Contains(o_Item, True, 0, 2, o_Host.Topic("API")))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A roll-up over a topic that holds two tags by hand, one of them also rolled up from a child:
+    ''' the other one stays listed as set by hand.
+    ''' </summary>
+    <Fact>
+    Public Sub Enable_OverHandSetTags_KeepsTheOtherHandSetTagListed()
+        HostSession.SetOption("WarnBeforeOverwrite", 0)
+        Try
+            Using o_Host As New HostSession()
+                o_Host.Topic("Design").TextLabels.AddTextLabel("Review", False)
+                o_Host.Topic("Design").TextLabels.AddTextLabel("Blocked", False)
+                Dim o_Form As PowerMarkersMM9.frmHotList = HotListModule.f_ActivePane(o_Host)
+                o_Host.Command("Active").Execute()
+
+                Assert.Contains("Design", HotListModule.f_Node(HotListModule.f_Tree(o_Form), "Tags", "Blocked").Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+            End Using
+        Finally
+            HostSession.DeleteOption("WarnBeforeOverwrite")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub HideCompletedTasks_TakesTheMarkersOfFinishedTasksOffTheList()
         Using o_Host As New HostSession()

@@ -21,4 +21,10 @@ Public Class LoadTests
         End Using
     End Sub
 
+    ''' <summary>Messages.ini text: each %nn code becomes its character, also two codes at the end.</summary>
+    <Fact>
+    Public Sub MessageLine_WithTwoCharacterCodesAtItsEnd_GetsBothReplaced()
+        Assert.Equal("Pane AB", PowerMarkersMM9.Utilities.f_MessagePlaceholders("Pane %41%42", True, False))
+    End Sub
+
 End Class

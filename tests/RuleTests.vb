@@ -38,4 +38,22 @@ Public Class RuleTests
         End Using
     End Sub
 
+    ''' <summary>A lone quote mark is a plain value, not an empty quoted one.</summary>
+    <Fact>
+    Public Sub Enable_RuleWithALoneQuoteAsItsValue_MatchesThatCharacter()
+        Using o_Host As New HostSession(b_Connect:=False)
+            o_Host.Doc.MapMarkerGroups.AddMarkerGroup("Quotes =", MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon) _
+                .AddIconMarker("Quoted $ text:contains:'", MmStockIcon.mmStockIconQuestion)
+            Dim m_Quoted As Topic = o_Host.Topic("Test").AddSubTopic("Bob's data")
+            Using o_Answerer As New ModalAnswerer(Function(o_Form) DialogResult.OK)
+                o_Host.Connect()
+                o_Host.Command("Active").Execute()
+                Assert.Empty(o_Answerer.Seen)
+            End Using
+
+            Assert.True(m_Quoted.Icons.ContainsStockIcon(MmStockIcon.mmStockIconQuestion))
+            Assert.False(o_Host.Topic("Release").Icons.ContainsStockIcon(MmStockIcon.mmStockIconQuestion))
+        End Using
+    End Sub
+
 End Class
