@@ -203,7 +203,7 @@ Friend Class clsCustomIcon
             If Not s__CleanSig.Length > 0 And b_Byte(i_Byte) = 0 And i_Byte > 0 Then Continue Do
 
             'Convert this byte to hex and add it to the string buffer
-            s__CleanSig = s__CleanSig & If(s__CleanSig.Length > 0, Hex(b_Byte(i_Byte)).PadLeft(2, "0"c), Hex(b_Byte(i_Byte)))
+            s__CleanSig = s__CleanSig & Hex(b_Byte(i_Byte)).PadLeft(If(s__CleanSig.Length > 0, 2, 1), "0"c)
 
           Loop
 
