@@ -672,7 +672,7 @@ Friend Module AutoMarkers
                 Case T_amk_FillColor, T_amk_FillColor2
                     f_TextToEnum = enumAutoMarkerKeyword.amk_FillColor
 
-                Case T_amk_FloatingTopic, "ft"
+                Case T_amk_FloatingTopic, T_amk_FloatingTopic2
                     f_TextToEnum = enumAutoMarkerKeyword.amk_FloatingTopic
 
                 Case T_amk_Folder, T_amk_Folder2
@@ -682,7 +682,7 @@ Friend Module AutoMarkers
                     f_TextToEnum = enumAutoMarkerKeyword.amk_FontColor
 
                 ' "ft" is taken by the floating-topic case above; the date rules read that as future.
-                Case T_amk_Future, "ft"
+                Case T_amk_Future, T_amk_Future2
                     f_TextToEnum = enumAutoMarkerKeyword.amk_Future
 
                 Case T_amk_Frame, T_amk_Frame2
@@ -1020,7 +1020,7 @@ Friend Module AutoMarkers
             Case enumAutoMarkerKeyword.amk_Task
 
                 ' Task rules never match for marker group type 4.
-                If e_GroupType <> CType(4, Mindjet.MindManager.Interop.MmMapMarkerGroupType) Then
+                If e_GroupType <> Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage Then
                     ' An unrecognised word in field 1 leaves the result False.
                     Select Case v_ConditionFields(1).e_Keyword
 
@@ -2950,13 +2950,13 @@ Friend Module AutoMarkers
 
             Case enumAutoMarkerKeyword.amk_FillColor
                 ' Fill-colour rules never match for marker group type 1.
-                If e_GroupType <> CType(1, Mindjet.MindManager.Interop.MmMapMarkerGroupType) Then
+                If e_GroupType <> Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor Then
                     b_Result = o.HasFillColor
                 End If
 
             Case enumAutoMarkerKeyword.amk_FontColor
                 ' Font-colour rules never match for marker group type 2.
-                If e_GroupType <> CType(2, Mindjet.MindManager.Interop.MmMapMarkerGroupType) Then
+                If e_GroupType <> Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor Then
                     b_Result = o.HasTextColor
                 End If
 
