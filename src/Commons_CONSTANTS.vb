@@ -8,16 +8,15 @@ Partial Module Commons
    ''' </summary>
    Friend Const T_MMVER = "MMVER"
 
-   '???????am
+   'am
    Friend Const T_MMBaseKey = "Software\Mindjet\MindManager\9"
-   '???????pm
+   'pm
    Friend Const T_MMResourceLanguageValue As String = "ResourceLanguage"
-   '???????os
+   'os
    Friend Const T_MMLocalLibraryDirectory As String = "LocalLibraryDirectory"
 
-   '??????? MM9 SETTINGS in REGISTRY
-   '??????? .
-   '??????? COMPLEX PaneGUI/Options ==> COMPLEX PaneGUI/Settings for all panes
+   ' MM9 SETTINGS in REGISTRY
+   ' COMPLEX PaneGUI/Options ==> COMPLEX PaneGUI/Settings for all panes
    '   Current Dock on Main
    '   each pane: TOP, HEIGHT, LEFT
    '   Fonts used
@@ -28,10 +27,10 @@ Partial Module Commons
    Friend Const T_MMMapFavoritesKey As String = "\Template\Map Favorites"
    Friend Const T_MMPackagesKey As String = "\Template\Packages"
 
-   '??????? for ability to reverse encryption of registry keys
+   ' for ability to reverse encryption of registry keys
    Friend Const T_Scramble = "dk9w &i*"
 
-   '??????? when I need a number that can't be any recorded index
+   ' when I need a number that can't be any recorded index
    Friend Const N_NoIndex = -9999
 
    ''' <summary>

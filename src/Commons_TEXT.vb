@@ -18,8 +18,8 @@ Partial Module Commons
          Optional ByVal s_8 As String = "%8%", _
          Optional ByVal s_9 As String = "%9%") As String
 
-      '??????? replace place holders
-      '??????? s_Message can contain &1;, &2; . . &9; which have to be replaced
+      ' replace place holders
+      ' s_Message can contain &1;, &2; . . &9; which have to be replaced
 
       s_Message = Utilities.f_MessagePlaceholders(s_Message, True, True)
 
@@ -99,14 +99,14 @@ Partial Module Commons
       Return s_EnumName
    End Function
 
-   '??????? rules:
-   '??????? wrap, PAD, quote to be separated, but to be called as f_Quote(f_Pad(f_Wrap( for most cases
-   '??????? usage:
-   '??????? -- f_Wrap: dialogue text, 30 < col < 50
-   '??????? -- f_Pad: to be used by most cases, to identify the limits without using
+   ' rules:
+   ' wrap, PAD, quote to be separated, but to be called as f_Quote(f_Pad(f_Wrap( for most cases
+   ' usage:
+   ' -- f_Wrap: dialogue text, 30 < col < 50
+   ' -- f_Pad: to be used by most cases, to identify the limits without using
    '                 font names and sizes, and unable to cut a width without ugly wraps
    '                 pre and post CRLFs
-   '??????? -- f_Quote: limits several different meanings to make same text more easy and
+   ' -- f_Quote: limits several different meanings to make same text more easy and
    '                    unambiguously understood. Can be used mostly for short s_Text, such
    '                    as a method name, etc. Can be combined with a PAD what will produce
    '                    <
@@ -114,10 +114,10 @@ Partial Module Commons
    '                    yyy
    '                    zzzzzzzzz
    '                    >
-   '??????? combination f_Quote(f_Pad()) can also be wrapped to ensure not missing a paddless
-   '??????? combination: f_Wrap(f_Quote(f_Pad(text)))
-   '??????? combination: f_Quote(f_Pad(f_Wrap(text)))
-   '??????? so original text can contain CRLFs which will count for padding and wrap
+   ' combination f_Quote(f_Pad()) can also be wrapped to ensure not missing a paddless
+   ' combination: f_Wrap(f_Quote(f_Pad(text)))
+   ' combination: f_Quote(f_Pad(f_Wrap(text)))
+   ' so original text can contain CRLFs which will count for padding and wrap
    Friend Function f_Space(ByVal i_Chars As Integer) As String
       ' Zero or a negative count gives "".
       f_Space = ""
@@ -131,7 +131,7 @@ Partial Module Commons
    ''' CRLF and any other trailing white space, so "a" &amp; vbCrLf becomes "   a".
    ''' </summary>
    Friend Function f_Indent(ByVal s_Text As String) As String
-      '??????? with 3 chars
+      ' with 3 chars
       s_Text = s_Text.Replace(vbCrLf, vbCrLf & "   ")
       If s_Text.EndsWith("   ") Then s_Text = s_Text.TrimEnd()
       f_Indent = "   " & s_Text
@@ -154,7 +154,7 @@ Partial Module Commons
          i_LineFeed = s_Text.IndexOf(vbLf, i_BeginLine)
          If i_LineFeed < 0 Then Exit Do
          If (i_LineFeed - i_BeginLine) > i_Columns Then
-            '??????? find next space before i_Columns
+            ' find next space before i_Columns
             i_Space = s_Text.LastIndexOf(" ", i_BeginLine + i_Columns, i_Columns)
 
             If i_Space < 0 Then
@@ -177,20 +177,20 @@ Partial Module Commons
       f_Wrap = s_Text.Replace(vbLf, vbCrLf)
    End Function
 
-   '??????? usage: f_Pad("matching a type to a class method name", , "<") gives
-   '??????? matching a type to a class method name<
-   '??????? adjacent (right to a previous surrounding character) bracket usage: ">" or "<" or "]" or "["
-   '??????? f_Pad("matching a type to a class method name", "<") gives
-   '??????? <matching a type to a class method name
-   '??????? surrounding quotation usage: """"
-   '??????? macro sections of 12 columns
-   '??????? <----------->
-   '??????? >
-   '??????? end of macro sections
-   '??????? macro sections of 14 columns
-   '??????? <------------> <
-   '??????? > >
-   '??????? end of macro sections
+   ' usage: f_Pad("matching a type to a class method name", , "<") gives
+   ' matching a type to a class method name<
+   ' adjacent (right to a previous surrounding character) bracket usage: ">" or "<" or "]" or "["
+   ' f_Pad("matching a type to a class method name", "<") gives
+   ' <matching a type to a class method name
+   ' surrounding quotation usage: """"
+   ' macro sections of 12 columns
+   ' <----------->
+   ' >
+   ' end of macro sections
+   ' macro sections of 14 columns
+   ' <------------> <
+   ' > >
+   ' end of macro sections
 
    Friend Function f_Pad(ByVal s_Text As String, _
          Optional ByVal s_PadLeft As String = "", _
@@ -207,7 +207,7 @@ Partial Module Commons
       Return "<" & s_Text & ">"
    End Function
 
-   '??????? read and write helpers
+   ' read and write helpers
    Friend Function f_OpenOptionsRegKey(Optional ByVal s_Keyname As String = "") As RegistryKey
       If s_Keyname.Length = 0 Then
          ' An empty name falls back to the key name held in the resources.
@@ -355,16 +355,16 @@ Partial Module Commons
       Return i_Ret
    End Function
 
-   '??????? encode and scrambling
-   '??????? mix stuff to hide what's stored in registry and make it non obvious to read the keys or
-   '??????? decode the signature xxx... to get what signed it
+   ' encode and scrambling
+   ' mix stuff to hide what's stored in registry and make it non obvious to read the keys or
+   ' decode the signature xxx... to get what signed it
 
-   '??????? called to save sig.initial on signing a map
+   ' called to save sig.initial on signing a map
    Friend Function f_Serialise(ByVal s_In As String) As String
       Return f_StringToHex(f_Scramble(s_In, T_Scramble))
    End Function
 
-   '??????? called to unscramble a sig.initial from a map which may have been signed
+   ' called to unscramble a sig.initial from a map which may have been signed
    Friend Function f_Unserialise(ByVal s_In As String) As String
       Return f_Scramble(f_StringFromHex(s_In), T_Scramble)
    End Function
@@ -428,7 +428,7 @@ Partial Module Commons
    End Function
 
    Friend Function f_CharIsHex(ByVal c_In As Char) As Boolean
-      '??????? case of hex digit - ordering is correct on ASCII: from 0-9, then A-F, then a-f
+      ' case of hex digit - ordering is correct on ASCII: from 0-9, then A-F, then a-f
       Dim i_Asc As Integer = Asc(Char.ToLower(c_In))
       ' 48 to 57 are "0" to "9" and 97 to 102 are "a" to "f". Lower-casing first lets "A" to "F"
       ' pass.
@@ -463,7 +463,7 @@ Partial Module Commons
              Hex(s_Hash.Length * 3) & StrReverse(s_Hash.Substring(i_In, s_Hash.Length - i_In))
    End Function
 
-   '??????? T_Scramble is a fixed constant. pass just becomes some kind of key to unscramble
+   ' T_Scramble is a fixed constant. pass just becomes some kind of key to unscramble
    Friend Function f_Scramble(ByVal s_In As String, ByVal s_Pass As String) As String
       Dim i_In As Integer = 0
       Dim i_Pass As Integer = 0

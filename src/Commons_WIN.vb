@@ -18,7 +18,7 @@ Partial Module Commons
    ''' </summary>
    Friend Function f_GetAssemblyPath() As String
       If s_AssemblyPath.Length = 0 Then
-         '??????? May use Uri as a more robust way to access the location of this assembly in the context of deployment.
+         ' May use Uri as a more robust way to access the location of this assembly in the context of deployment.
          ' Codebase may return a useless location
          Dim u As Uri = New Uri(System.Reflection.Assembly.GetExecutingAssembly.CodeBase())
          s_AssemblyPath = System.IO.Path.GetDirectoryName(u.LocalPath) & Path.DirectorySeparatorChar
@@ -37,7 +37,7 @@ Partial Module Commons
       Dim as_Path() As String = {""}
       Dim s_Try As String = ""
 
-      '??????? try in the assembly path and then in the subsequent directories, if any to be inspected
+      ' try in the assembly path and then in the subsequent directories, if any to be inspected
 
       f_FindFile = False
       For Each s_Try In as_Path
@@ -65,10 +65,10 @@ Partial Module Commons
       o_Process = New System.Diagnostics.Process()
 
       With o_Process
-         '??????? fill in the .StartInfo and toggle UseShellExecute
+         ' fill in the .StartInfo and toggle UseShellExecute
          .StartInfo.FileName = s_Path & s_File
 
-         '??????? .UseShellExecute = False triggers a protection violation on XP Pro when shelling docanno
+         ' .UseShellExecute = False triggers a protection violation on XP Pro when shelling docanno
          .StartInfo.UseShellExecute = True
          .StartInfo.RedirectStandardOutput = False
 
@@ -93,7 +93,7 @@ Partial Module Commons
 
          .Start()
 
-         Threading.Thread.Sleep(250) '??????? + late documentation created by mm9
+         Threading.Thread.Sleep(250) ' + late documentation created by mm9
 
       End With
       o_Process.Dispose()
@@ -112,7 +112,7 @@ Partial Module Commons
 
       o_Process = New System.Diagnostics.Process()
       With o_Process
-         '??????? fill in the .StartInfo and toggle UseShellExecute
+         ' fill in the .StartInfo and toggle UseShellExecute
          .StartInfo.FileName = T_ChmApp 'hh.exe, the Microsoft's "HTML Help" viewer
          .StartInfo.UseShellExecute = True
          .StartInfo.RedirectStandardOutput = False
@@ -122,7 +122,7 @@ Partial Module Commons
          .StartInfo.Arguments = s_Command.Trim() 'having removed the final and/or initial spaces of the root parameter
 
          .Start()
-         Threading.Thread.Sleep(250) '??????? + late documentation created by mm9
+         Threading.Thread.Sleep(250) ' + late documentation created by mm9
       End With
       o_Process.Dispose()
       o_Process = Nothing

@@ -10,7 +10,7 @@ Imports System.Runtime.InteropServices
 ProgIdAttribute("PowerMarkersMM9.Connect")> Public Class Connect
    Implements Extensibility.IDTExtensibility2
 
-   '??????? This class is a couple of wrappers to transfer control from MM9 application to ConnectFunctions
+   ' This class is a couple of wrappers to transfer control from MM9 application to ConnectFunctions
 
    Sub OnConnection(ByVal application As Object, ByVal connectMode As Extensibility.ext_ConnectMode, ByVal addInInst As Object, ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnConnection
       ConnectFunctions.p_OnConnection(application, connectMode, addInInst, custom)

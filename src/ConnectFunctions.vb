@@ -22,7 +22,7 @@ Friend Module ConnectFunctions
                             ByVal addInInst As Object, _
                             ByRef custom As System.Array)
 
-    Dim s_Messages As String ' Initial log messages from add-in load
+    Dim s_LoadReport As String ' Initial log messages from add-in load
 
     ' An empty path means no logging. It is set before the registry read so that the later Length
     ' checks never see Nothing.
@@ -51,7 +51,7 @@ Friend Module ConnectFunctions
 
       ' Load external messages from configuration files
       ' -----------------------------------------------
-      s_Messages = f_LoadMessages()
+      s_LoadReport = f_LoadMessages()
 
       ' Debug log
       ' -----------------
@@ -73,7 +73,7 @@ Friend Module ConnectFunctions
       End If
       p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnConnection() started", False)
       '           Report external messages which have been loaded from configuration files
-      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, s_Messages, False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, s_LoadReport, False)
       '           Any version information which doesn't show correctly in the products list
       '           or relates directly to the code we are running is also reported here
       p_Trace(clsTracePane.enumTraceLevel.trl_Normal, f_GetMessage(1, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)

@@ -135,15 +135,15 @@ Friend Module Utilities
     ''' Each group type number appears once; type 8 is not in this order.
     ''' </summary>
     Friend e_GroupTypeOrder() As Mindjet.MindManager.Interop.MmMapMarkerGroupType = _
-        {CType(3, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-         CType(4, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-         CType(7, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-         CType(9, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-         CType(10, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-         CType(6, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-         CType(5, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-         CType(1, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-         CType(2, Mindjet.MindManager.Interop.MmMapMarkerGroupType)}
+        {Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority, _
+         Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage, _
+         Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTag, _
+         Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeSingleIcon, _
+         Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel, _
+         Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon, _
+         Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeResource, _
+         Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor, _
+         Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor}
 
     'Percent complete methods
     Friend i_PercentCompleteValues() As Integer = {0, 10, 25, 35, 50, 65, 75, 90, 100}
@@ -269,7 +269,7 @@ Friend Module Utilities
         'Given the percent value of a built-in task completion icon, return the Knowledge Base index
         'Note this Function returns an index in order to be able to find the original icon at the same
         ' point in the Knowledge Base regardless of what language it is in
-        Dim i_Index As Integer = -9999 'Assume failure
+        Dim i_Index As Integer = N_NoIndex 'Assume failure
         ' Valid input is 0 to 100; anything else gives -9999.
         If i_Percent >= LBound(i_PercentIndexes) And i_Percent <= UBound(i_PercentIndexes) Then
             i_Index = i_PercentIndexes(i_Percent)
@@ -298,7 +298,7 @@ Friend Module Utilities
     '-------------------------------------------------------------------------
     Friend Function f_IndexToPriorityEnum(ByVal i_Index As Integer) As Mindjet.MindManager.Interop.MmTaskPriority
         'Given the index of a built-in task completion icon, return the task priority enum
-        Dim e_Priority As Mindjet.MindManager.Interop.MmTaskPriority = CType(0, Mindjet.MindManager.Interop.MmTaskPriority)
+        Dim e_Priority As Mindjet.MindManager.Interop.MmTaskPriority = Mindjet.MindManager.Interop.MmTaskPriority.mmTaskPriorityNone
         ' Index 0 to 8 maps to priority 1 to 9. Out of range gives 0, which is not one of the
         ' listed priorities.
         If i_Index >= LBound(e_PriorityEnums) And i_Index <= UBound(e_PriorityEnums) Then
@@ -322,7 +322,7 @@ Friend Module Utilities
         'Params: s_Name = The name of the Priority icon to look up
         'Return: Priority enumeration, 0 if the name is not a priority name
         Dim i_Index As Integer
-        Dim e_Priority As Mindjet.MindManager.Interop.MmTaskPriority = CType(0, Mindjet.MindManager.Interop.MmTaskPriority)
+        Dim e_Priority As Mindjet.MindManager.Interop.MmTaskPriority = Mindjet.MindManager.Interop.MmTaskPriority.mmTaskPriorityNone
         For i_Index = LBound(s_PriorityNames) To UBound(s_PriorityNames)
             ' The match is exact and case-sensitive; an unknown name gives 0.
             If s_Name = s_PriorityNames(i_Index) Then
@@ -338,7 +338,7 @@ Friend Module Utilities
         'Params: e_Priority = The Priority value
         'Return:   The Knowledge Base index or -9999
         Dim i_Index As Integer
-        Dim i_Value As Integer = -9999
+        Dim i_Value As Integer = N_NoIndex
         For i_Index = LBound(e_PriorityEnums) To UBound(e_PriorityEnums)
             ' Returns the position, so priority 1 gives 0; 0 or any unlisted value gives
             ' -9999.
@@ -367,11 +367,11 @@ Friend Module Utilities
 
     Friend Function f_GetPMVersion() As String
         'Get the correct PowerMarkers version
-        Return CStr(GetExecutingAssembly.GetName().Version.Major.ToString & "." & CStr(GetExecutingAssembly.GetName().Version.Minor).ToString)
+        Return GetExecutingAssembly.GetName().Version.Major.ToString & "." & GetExecutingAssembly.GetName().Version.Minor.ToString
     End Function 'f_GetPMVersion
 
     Friend Function f_GetPMBuild() As String
-        Return CStr(GetExecutingAssembly.GetName().Version.Major.ToString & "." & GetExecutingAssembly.GetName().Version.Minor.ToString & "." & GetExecutingAssembly.GetName().Version.Build.ToString)
+        Return GetExecutingAssembly.GetName().Version.Major.ToString & "." & GetExecutingAssembly.GetName().Version.Minor.ToString & "." & GetExecutingAssembly.GetName().Version.Build.ToString
     End Function 'f_GetPMBuild
 
     Friend Function f_GetMMTargetVersion() As String
@@ -663,25 +663,25 @@ Friend Module Utilities
         Return s_Message
     End Function 'f_LoadMessages
 
-    Friend Function f_ParseMessage(ByVal s_0 As String) As Integer
+    Friend Function f_ParseMessage(ByVal s_Line As String) As Integer
         'Parse a single ini file line looking for message definitions
-        'Params: s_0 = The string to parse
+        'Params: s_Line = The string to parse
         'Return: 1 for success (process message counter) else 0 for fail
         Dim i_Index As Integer
         Dim s_Index As String
         Dim s_Message As String
         Dim i_Return As Integer = 0
-        If Not s_0 Is Nothing AndAlso s_0.Length > 0 Then
-            ' TrimStart with a null array strips leading white space only. The text after "="
+        If Not s_Line Is Nothing AndAlso s_Line.Length > 0 Then
+            ' TrimStart with no argument strips leading white space only. The text after "="
             ' keeps its own spacing, so "12 = Hello" stores " Hello".
-            s_0 = s_0.TrimStart(CType(Nothing, Char()))
-            If Not s_0.StartsWith(";") Then
-                i_Index = s_0.IndexOf("=")
+            s_Line = s_Line.TrimStart()
+            If Not s_Line.StartsWith(";") Then
+                i_Index = s_Line.IndexOf("=")
                 ' A key is required before the first "=". Everything after that first "=",
                 ' including any further "=" signs, is the message text.
                 If i_Index > 0 Then
-                    s_Index = s_0.Substring(0, i_Index).Trim
-                    s_Message = s_0.Substring(i_Index + 1, s_0.Length - (i_Index + 1))
+                    s_Index = s_Line.Substring(0, i_Index).Trim
+                    s_Message = s_Line.Substring(i_Index + 1, s_Line.Length - (i_Index + 1))
                     If IsNumeric(s_Index) Then
                         'We have a message identifier
                         i_Index = CInt(s_Index)
@@ -1197,12 +1197,12 @@ Friend Module Utilities
     ''' <summary>
     ''' Returns False and writes nothing when the priority is read-only.
     ''' </summary>
-    Friend Function f_WriteTaskPriority(ByVal m_Task As Mindjet.MindManager.Interop.Task, ByVal v_Priority As Mindjet.MindManager.Interop.MmTaskPriority) As Boolean
+    Friend Function f_WriteTaskPriority(ByVal m_Task As Mindjet.MindManager.Interop.Task, ByVal e_Priority As Mindjet.MindManager.Interop.MmTaskPriority) As Boolean
         'Write to the priority property of a task
         '(If Sig Lists are active, this may be read-only and we can't change the setting!)
         Dim b_Return As Boolean
         If f_TaskPriorityIsRW(m_Task) Then
-            m_Task.Priority = v_Priority
+            m_Task.Priority = e_Priority
             b_Return = True
         Else
             b_Return = False
@@ -1762,16 +1762,16 @@ Friend Module Utilities
         If Not e_Behaviour = Utilities.enumManagedBehaviour.mgb_Unmanaged And Not e_Behaviour = Utilities.enumManagedBehaviour.mgb_HotListOnly Then
             'Validate if this group is a legitimate one given current behaviours
             Select Case e_Type
-                Case CType(3, Mindjet.MindManager.Interop.MmMapMarkerGroupType)
+                Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority
                     If Not e_Behaviour = Utilities.enumManagedBehaviour.mgb_OrderForwards And Not e_Behaviour = Utilities.enumManagedBehaviour.mgb_OrderReverse Then
                         e_Behaviour = Utilities.enumManagedBehaviour.mgb_OrderForwards
                     End If
-                Case CType(4, Mindjet.MindManager.Interop.MmMapMarkerGroupType)
+                Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage
                     If e_Behaviour = Utilities.enumManagedBehaviour.mgb_Combining Then
                         e_Behaviour = Utilities.enumManagedBehaviour.mgb_Averaging
                     End If
-                Case CType(5, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                     CType(10, Mindjet.MindManager.Interop.MmMapMarkerGroupType)
+                Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeResource, _
+                     Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel
                     ' This includes mgb_Any and both order behaviours; none of them survive
                     ' for these types.
                     If e_Behaviour <> Utilities.enumManagedBehaviour.mgb_Combining Then
@@ -1782,10 +1782,10 @@ Friend Module Utilities
                             e_Behaviour = Utilities.enumManagedBehaviour.mgb_Combining
                         End If
                     End If
-                Case CType(1, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                     CType(2, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                     CType(6, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                     CType(9, Mindjet.MindManager.Interop.MmMapMarkerGroupType)
+                Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor, _
+                     Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor, _
+                     Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon, _
+                     Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeSingleIcon
                     ' For a mutually exclusive group the non-strict fallback is forward order,
                     ' not combining.
                     If b_IsMutex And (e_Behaviour = Utilities.enumManagedBehaviour.mgb_Combining Or e_Behaviour = Utilities.enumManagedBehaviour.mgb_Averaging) Then
@@ -1827,15 +1827,15 @@ Friend Module Utilities
         ' each map marker group type
         Dim b_Return As Boolean = b_GroupMutex
         Select Case e_GroupType
-            Case CType(1, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(2, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(3, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(4, Mindjet.MindManager.Interop.MmMapMarkerGroupType)
+            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage
                 If Not b_GroupMutex Then b_Return = True
-            Case CType(5, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(7, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(8, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(10, Mindjet.MindManager.Interop.MmMapMarkerGroupType)
+            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeResource, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTag, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel
                 If b_GroupMutex Then b_Return = False
         End Select
         Return b_Return
@@ -1896,13 +1896,13 @@ Friend Module Utilities
         'new document without user intervention.
         Dim b_MandatoryType As Boolean
         Select Case e_GroupType
-            Case CType(1, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(2, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(3, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(4, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(5, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(7, Mindjet.MindManager.Interop.MmMapMarkerGroupType), _
-                 CType(10, Mindjet.MindManager.Interop.MmMapMarkerGroupType)
+            Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeResource, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTag, _
+                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel
                 b_MandatoryType = True
             Case Else
                 b_MandatoryType = False
@@ -1984,25 +1984,25 @@ Friend Module Utilities
 
     Friend Function f_ModifyBitmap(ByVal o_Bitmap As System.Drawing.Bitmap, ByVal i_ARGBValue As Integer) As Boolean
         'Replace every pure red pixel with the given colour
-        Dim n As Integer
-        Dim m As Integer
+        Dim i_X As Integer
+        Dim i_Y As Integer
         Dim m_Color As Color
-        Dim flag As Boolean = False
-        For n = 0 To o_Bitmap.Width - 1
-            For m = 0 To o_Bitmap.Height - 1
-                m_Color = o_Bitmap.GetPixel(n, m)
+        Dim b_Changed As Boolean = False
+        For i_X = 0 To o_Bitmap.Width - 1
+            For i_Y = 0 To o_Bitmap.Height - 1
+                m_Color = o_Bitmap.GetPixel(i_X, i_Y)
                 ' &HFFFF0000 is an Integer literal in VB, so it compares directly with ToArgb.
                 ' Only fully opaque pure red matches, and red with any transparency is left
                 ' alone. The bitmap is changed in place, and True means at least one pixel
                 ' changed.
                 If m_Color.ToArgb = &HFFFF0000 Then
                     m_Color = Color.FromArgb(i_ARGBValue)
-                    o_Bitmap.SetPixel(n, m, m_Color)
-                    flag = True
+                    o_Bitmap.SetPixel(i_X, i_Y, m_Color)
+                    b_Changed = True
                 End If
-            Next m
-        Next n
-        Return flag
+            Next i_Y
+        Next i_X
+        Return b_Changed
     End Function 'f_ModifyBitmap
 
 #End Region
