@@ -1045,7 +1045,7 @@ Friend Class clsMap
                   Me.m__CentralTopic = o_CentralTopic
 
                   ' Rebuild the hotlist whenever the center topic is changed.
-                  Me.o__HotList.Orphan(-9999, -9999, Nothing)
+                  Me.o__HotList.Orphan(N_NoIndex, N_NoIndex, Nothing)
                   ' While set, ContainsChangedTopic answers True for every topic, so the whole map
                   ' is recomputed. It is cleared when the update finishes or aborts.
                   Me.b__AllTopicsChanged = True
@@ -1337,7 +1337,7 @@ Friend Class clsMap
             Me.o__ChangePool.Remove(o_DocumentObject)
             ' Deletions are handled whenever active-mode events are on, even without auto mode.
             ' The hot list and pools must not keep references to a topic that no longer exists.
-            Me.o__HotList.Orphan(-9999, -9999, m_Topic)
+            Me.o__HotList.Orphan(N_NoIndex, N_NoIndex, m_Topic)
             If Me.o__ParentPool.ContainsPrimary(o_DocumentObject) Then
               o_Topic = Me.o__ParentPool.SecondaryTopicA(o_DocumentObject)
               ' The deleted topic's parent is queued so markers depending on its children are
@@ -1494,7 +1494,7 @@ Friend Class clsMap
       ' Each filtered topic leaves the change pool and the hot list, so no marker work is done on
       ' hidden topics.
       Me.o__ChangePool.Remove(m_Topic)
-      Me.o__HotList.Orphan(-9999, -9999, m_Topic)
+      Me.o__HotList.Orphan(N_NoIndex, N_NoIndex, m_Topic)
 
       ' Only the root queues its nearest unfiltered ancestor. Queuing it per descendant would only
       ' repeat the same topic.
@@ -1704,12 +1704,12 @@ Friend Class clsMap
       ' -9999, so the absent fields identify a group, marker or topic node.
       If f_ParseTreeViewNodeKey(.SelectedNode.Name, i_GroupIndex, i_MarkerIndex, i_HotListIndex) Then
 
-        If i_MarkerIndex = -9999 Then
+        If i_MarkerIndex = N_NoIndex Then
 
           ' Expand/Collapse nodes
           .SelectedNode.Toggle()
 
-        ElseIf i_HotListIndex = -9999 Then
+        ElseIf i_HotListIndex = N_NoIndex Then
 
           ' In editing mode a marker node toggles that marker on the selected topics. Otherwise it
           ' only expands or collapses.
@@ -1771,7 +1771,7 @@ Friend Class clsMap
         o_TopicWrap = New clsTopicWrapper(Me.m__Document.Selection.Item(i), Me.b__HideCompletedTasks)
 
         ' First check for all topics that they all have the same MarkerType
-        b_Selected = (Me.o__ManagedMarkerSet(i_GroupIndex)(i_MarkerIndex).GetPhysicalMarker(o_TopicWrap, False) <> -9999)
+        b_Selected = (Me.o__ManagedMarkerSet(i_GroupIndex)(i_MarkerIndex).GetPhysicalMarker(o_TopicWrap, False) <> N_NoIndex)
         o_TopicWrap.Destroy()
         o_TopicWrap = Nothing
 
@@ -2361,23 +2361,23 @@ Friend Class clsMap
   '------------------------------------------------------------------------------
   ' Convert formatted citation into lookup key
   '------------------------------------------------------------------------------
-  Private Function f_BuildTreeViewNodeKey(Optional ByVal i_GroupIndex As Integer = -9999, _
-                                         Optional ByVal i_MarkerIndex As Integer = -9999, _
-                                         Optional ByVal i_HotListIndex As Integer = -9999) As String
+  Private Function f_BuildTreeViewNodeKey(Optional ByVal i_GroupIndex As Integer = N_NoIndex, _
+                                         Optional ByVal i_MarkerIndex As Integer = N_NoIndex, _
+                                         Optional ByVal i_HotListIndex As Integer = N_NoIndex) As String
 
     Dim s_Key As String
 
     ' This produces "g,m,h," with an empty field for each omitted (-9999) index. Group 2, marker
     ' 5, hot-list item 17 gives "2,5,17,", and group 2 alone gives "2,,,".
-    s_Key = f_Format("%2%%1%%3%%1%%4%%1%", ",", IIf(i_GroupIndex = -9999, "", i_GroupIndex.ToString), IIf(i_MarkerIndex = -9999, "", i_MarkerIndex.ToString), IIf(i_HotListIndex = -9999, "", i_HotListIndex.ToString), "%5%", "%6%", "%7%", "%8%", "%9%")
-    If Not i_GroupIndex = -9999 Then
+    s_Key = f_Format("%2%%1%%3%%1%%4%%1%", ",", IIf(i_GroupIndex = N_NoIndex, "", i_GroupIndex.ToString), IIf(i_MarkerIndex = N_NoIndex, "", i_MarkerIndex.ToString), IIf(i_HotListIndex = N_NoIndex, "", i_HotListIndex.ToString), "%5%", "%6%", "%7%", "%8%", "%9%")
+    If Not i_GroupIndex = N_NoIndex Then
 
       If i_GroupIndex >= 0 And i_GroupIndex < Me.o__ManagedMarkerSet.Count Then
 
         ' Signatures follow the third comma, so the parser never reads them, even if they contain
         ' commas. A node built for an earlier configuration then no longer matches.
         s_Key &= Me.o__ManagedMarkerSet(i_GroupIndex).Signature
-        If Not i_MarkerIndex = -9999 Then
+        If Not i_MarkerIndex = N_NoIndex Then
           If (i_MarkerIndex >= 0) And i_MarkerIndex < Me.o__ManagedMarkerSet(i_GroupIndex).Count Then
             s_Key &= Me.o__ManagedMarkerSet(i_GroupIndex)(i_MarkerIndex).Signature(True)
           Else
@@ -2408,9 +2408,9 @@ Friend Class clsMap
     Dim b_OK As Boolean
     Dim a_Values() As String
 
-    i_GroupIndex = -9999
-    i_MarkerIndex = -9999
-    i_HotListIndex = -9999
+    i_GroupIndex = N_NoIndex
+    i_MarkerIndex = N_NoIndex
+    i_HotListIndex = N_NoIndex
 
     Try
       ' Any non-blank name succeeds. Fewer than three fields leaves all indexes at -9999, while a

@@ -95,7 +95,7 @@ Friend Class clsMaps
         I = f_IndexOfDocument(m_Document)
 
         ' -9999 is the not-found result of the index lookups.
-        If (I <> (-9999)) Then
+        If (I <> N_NoIndex) Then
 
             If Not o__Maps(I) Is Nothing Then
                 o__Maps(I).Destroy()
@@ -119,13 +119,13 @@ Friend Class clsMaps
     Friend ReadOnly Property ActiveMode() As Boolean
         Get
 
-            Dim ReadOnlyResult As Boolean = False
+            Dim b_Result As Boolean = False
 
             If HasActiveMap Then
-                ReadOnlyResult = o__ActiveMap.ActiveMode
+                b_Result = o__ActiveMap.ActiveMode
             End If
 
-            Return ReadOnlyResult
+            Return b_Result
 
         End Get
     End Property
@@ -141,13 +141,13 @@ Friend Class clsMaps
     Friend ReadOnly Property AutoMode() As Boolean
         Get
 
-            Dim ReadOnlyResult As Boolean = False
+            Dim b_Result As Boolean = False
 
             If HasActiveMap Then
-                ReadOnlyResult = o__ActiveMap.AutoMode
+                b_Result = o__ActiveMap.AutoMode
             End If
 
-            Return ReadOnlyResult
+            Return b_Result
 
         End Get
     End Property
@@ -263,7 +263,7 @@ Friend Class clsMaps
 
         Dim I As Integer = f_IndexOfDocument(m_Document)
 
-        If (I = (-9999)) Then
+        If (I = N_NoIndex) Then
             I = f_FirstFree(m_Document)
         End If
 
@@ -300,16 +300,16 @@ Friend Class clsMaps
 
     End Function
     Friend Function ContainsMap(ByVal o_Map As clsMap) As Boolean
-        Return (f_IndexOfMap(o_Map) <> (-9999))
+        Return (f_IndexOfMap(o_Map) <> N_NoIndex)
     End Function
     Friend Function ContainsDocument(ByVal m_Document As Mindjet.MindManager.Interop.Document) As Boolean
-        Return (f_IndexOfDocument(m_Document) <> (-9999))
+        Return (f_IndexOfDocument(m_Document) <> N_NoIndex)
     End Function
     Private Function f_IndexOfDocument(ByVal m_Document As Mindjet.MindManager.Interop.Document) As Integer
 
         Dim I As Integer
 
-        f_IndexOfDocument = (-9999)
+        f_IndexOfDocument = N_NoIndex
 
         If (m_Document Is Nothing) Then
         Else
@@ -330,7 +330,7 @@ Friend Class clsMaps
 
         Dim I As Integer
 
-        f_IndexOfMap = (-9999)
+        f_IndexOfMap = N_NoIndex
 
         If (o_Map Is Nothing) Then
         Else

@@ -166,7 +166,7 @@ Friend Class clsTopicWrapper
 	'	=========================================================
 	'	*** Topic text ***
 	'	=========================================================
-	Friend ReadOnly Property Text(ByVal b_Clean As Boolean, Optional ByVal b_StripMatch As AutoMarkers.enumAutoMarkerKeyword = AutoMarkers.enumAutoMarkerKeyword.amk_Undefined, Optional ByVal s_StripText As String = "") As String
+	Friend ReadOnly Property Text(ByVal b_Clean As Boolean, Optional ByVal e_StripMatch As AutoMarkers.enumAutoMarkerKeyword = AutoMarkers.enumAutoMarkerKeyword.amk_Undefined, Optional ByVal s_StripText As String = "") As String
 		Get
 			' Raw and cleaned text are read once per wrapper and then held here. The strip
 			' branches below update both copies and the topic together, so later reads see the
@@ -177,7 +177,7 @@ Friend Class clsTopicWrapper
 			' amk_Undefined, or any mode not listed, just returns the text. Each strip mode
 			' returns the keyword on a match and "" otherwise. An empty keyword always returns ""
 			' and changes nothing.
-			Select Case b_StripMatch
+			Select Case e_StripMatch
 
 				Case AutoMarkers.enumAutoMarkerKeyword.amk_StartsWith
 					If s_StripText.Length = 0 Then Return ""
@@ -596,15 +596,15 @@ Friend Class clsTopicWrapper
 		'	date.
 		If IsIncompleteTask Then
 			If HasDueDate Then
-				Dim i_PercentRemaining As Integer = 0
+				Dim i_DaysRemaining As Integer = 0
 				If HasDuration Then
 					' The work length in days comes from the task duration when there is one.
 					' Otherwise it is the inclusive span from start to due: start on the 1st and
 					' due on the 10th gives 10 days. With neither it stays 0.
-					i_PercentRemaining = DurationInDays
+					i_DaysRemaining = DurationInDays
 				Else
 					If HasStartDate Then
-						i_PercentRemaining = DueDate.Subtract(StartDate).Days + 1
+						i_DaysRemaining = DueDate.Subtract(StartDate).Days + 1
 					End If
 				End If
 				' Scales the length to the share of work still to do. Example: 10 days at 40%
@@ -614,11 +614,11 @@ Friend Class clsTopicWrapper
 				' date minus (days left − 1). For example, due on the 20th with 6 days left is
 				' flagged from the 16th. With 0 days left the cut-off is the day after the due
 				' date.
-				i_PercentRemaining = Convert.ToInt32(Math.Round(New Decimal(i_PercentRemaining * PercentCompleteRemaining)) / 100)
+				i_DaysRemaining = Convert.ToInt32(Math.Round(New Decimal(i_DaysRemaining * PercentCompleteRemaining)) / 100)
 
 				'	Return a True result if the latest date on which the remaining
 				'	duration can still be completed by the due date has passed.
-				b_Result = (f_StartDateEarliestToday() > DueDate.AddDays(1 - i_PercentRemaining).Date)
+				b_Result = (f_StartDateEarliestToday() > DueDate.AddDays(1 - i_DaysRemaining).Date)
 
 			Else
 				' Without a due date, only an unstarted task is judged. A started task without a
@@ -962,7 +962,7 @@ Friend Class clsTopicWrapper
 	Friend ReadOnly Property HasPriority() As Boolean
 		Get
 			' Priority 0 means none, and both sides are always evaluated.
-			Static b_Result As Boolean = Not (Priority = 0) And PriorityIsRW
+			Static b_Result As Boolean = Not (Priority = MindManager.Interop.MmTaskPriority.mmTaskPriorityNone) And PriorityIsRW
 			Return b_Result
 		End Get
 	End Property
