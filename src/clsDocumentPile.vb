@@ -34,7 +34,7 @@ Friend Class clsDocumentPile
 
         '---  Remove all documents
         Dim i_Ptr As Integer
-        For i_Ptr = 0 To i__Count - 1 Step 1
+        For i_Ptr = 0 To i__Count - 1
             If m_Documents(i_Ptr) IsNot Nothing Then
                 m_Documents(i_Ptr) = Nothing
             End If
@@ -114,7 +114,7 @@ Friend Class clsDocumentPile
             '---  Eliminate that slot
             m_Documents(i_Ptr) = Nothing
             '---  Compact the array
-            For i_Index = i_Ptr To i__Count - 2 Step 1
+            For i_Index = i_Ptr To i__Count - 2
                 m_Documents(i_Index) = m_Documents(i_Index + 1)
             Next i_Index
             m_Documents(i__Count - 1) = Nothing
@@ -153,7 +153,7 @@ Friend Class clsDocumentPile
 
         '---  Locate the given item
         i_Ptr = -1
-        For i_Index = 0 To i__Count - 1 Step 1
+        For i_Index = 0 To i__Count - 1
             If m_Documents(i_Index) Is m_Item Then
                 i_Ptr = i_Index
                 Exit For
@@ -176,7 +176,7 @@ Friend Class clsDocumentPile
         s_Line += vbNewLine & i__Count.ToString & " items"
 
         '---  List the documents
-        For i_Ptr = 0 To i__Count - 1 Step 1
+        For i_Ptr = 0 To i__Count - 1
             ' Reading Name from a document that is no longer available can throw, so each entry is
             ' guarded and the dump carries on.
             Try

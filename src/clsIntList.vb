@@ -73,7 +73,7 @@ Friend Class clsIntList
   Default Friend Property Item(ByVal i_Index As Integer) As Integer
     Get
       '
-      Item = -9999
+      Item = N_NoIndex
       '
       If i_Index >= 0 And i_Index < i__Count Then
         '

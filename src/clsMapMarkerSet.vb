@@ -166,7 +166,7 @@ Friend Class clsMapMarkerSet
         ' Non-default configuration; either a group is managed, RollupCT, IncludeFiltered, IncludeOrphans
         ' or IgnoreLegends differs from its default
         Get
-            Dim e_MarkerExtender As Mindjet.MindManager.Interop.MapMarkerGroup
+            Dim m_MarkerGroup As Mindjet.MindManager.Interop.MapMarkerGroup
             If b__HasCustomConfig = enumExtendedBoolean.exb_Neither Then
                 ' Read the configuration if not set
                 If f_ReadDocSetting(o__Map.Document, "HasCustomConfig", False) Then
@@ -184,17 +184,17 @@ Friend Class clsMapMarkerSet
                         b__HasCustomConfig = enumExtendedBoolean.exb_True
                     Else
                         ' Check the marker groups - something other than unmanaged is a "custom" setting
-                        For Each e_MarkerExtender In o__Map.Document.MapMarkerGroups
+                        For Each m_MarkerGroup In o__Map.Document.MapMarkerGroups
                             ' A group counts as custom when its validated behaviour, read from the
                             ' group's custom settings, is anything but unmanaged.
-                            If f_ValidateGroupBehaviour(f_GroupBehaviourFromGroup(e_MarkerExtender, True), _
-                                                        e_MarkerExtender.MutuallyExclusive, _
-                                                        e_MarkerExtender.Type) <> enumManagedBehaviour.mgb_Unmanaged Then
+                            If f_ValidateGroupBehaviour(f_GroupBehaviourFromGroup(m_MarkerGroup, True), _
+                                                        m_MarkerGroup.MutuallyExclusive, _
+                                                        m_MarkerGroup.Type) <> enumManagedBehaviour.mgb_Unmanaged Then
                                 b__HasCustomConfig = enumExtendedBoolean.exb_True
                                 Exit For
                             End If
                         Next
-                        e_MarkerExtender = Nothing
+                        m_MarkerGroup = Nothing
                     End If
 
                     ' Write back
@@ -775,7 +775,7 @@ Friend Class clsMapMarkerSet
                 o_SetStack.Item(0).SubLists = New clsIntLists(Me)
 
                 ' Decide whether to start here or skip the marker processing of the central topic
-                If CBool(o_SetStack.Item(0).Topic.IsCentralTopic) And Not Me.RollupCT Then
+                If o_SetStack.Item(0).Topic.IsCentralTopic And Not Me.RollupCT Then
                     ' Process the main topics only
                     o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_2_CheckMainTopics
                 Else
@@ -785,7 +785,7 @@ Friend Class clsMapMarkerSet
                         ' callouts and subtopics as children. Other topics take callouts, the
                         ' boundary summary topic and subtopics. Floating topics and relationships
                         ' are only walked from the central topic.
-                        If CBool(o_SetStack.Item(0).Topic.IsCentralTopic) Then
+                        If o_SetStack.Item(0).Topic.IsCentralTopic Then
                             ' Start with the floating topics
                             o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_3_CheckFloatingTopics
                             Debug.Print( "STEP - sms_1_StartTopic COMPLETE - Level 2 jump" )
@@ -807,7 +807,7 @@ Friend Class clsMapMarkerSet
                 ' Iterate through all children (subtopics) directly
                 Debug.Print( "STEP - sms_2_CheckMainTopics - " & o_SetStack.Item( 0 ).Topic.Text )
                 o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_2_CheckFloatingTopics
-                If CBool(o_SetStack.Item(0).Topic.SubTopics(b_IncludeSubFloats).Count > 0) Then
+                If o_SetStack.Item(0).Topic.SubTopics(b_IncludeSubFloats).Count > 0 Then
                     o_SetStack.Item(0).Counter1 = 0
                     o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_2_ProcMainTopics
                 End If
@@ -827,7 +827,7 @@ Friend Class clsMapMarkerSet
             Case enumSetMarkerStep.sms_2_CheckFloatingTopics
                 Debug.Print( "STEP - sms_2_CheckFloatingTopics - " & o_SetStack.Item( 0 ).Topic.Text )
                 o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_2_CheckRelationships
-                If CBool(o_SetStack.Item(0).Topic.Document.FloatingTopics(b_IncludeSubFloats).Count > 0) Then
+                If o_SetStack.Item(0).Topic.Document.FloatingTopics(b_IncludeSubFloats).Count > 0 Then
                     o_SetStack.Item(0).Counter1 = 0
                     o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_2_ProcFloatingTopics
                 End If
@@ -847,7 +847,7 @@ Friend Class clsMapMarkerSet
             Case enumSetMarkerStep.sms_2_CheckRelationships
                 Debug.Print( "STEP - sms_2_CheckRelationships - " & o_SetStack.Item( 0 ).Topic.Text )
                 o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_2_FinishTopic
-                If CBool(o_SetStack.Item(0).Topic.Document.Range(MmRange.mmRangeAllRelationships, False).Count > 0) Then
+                If o_SetStack.Item(0).Topic.Document.Range(MmRange.mmRangeAllRelationships, False).Count > 0 Then
                     o_SetStack.Item(0).Counter2 = 0
                     ' Go through the relationships
                     o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_2_CheckRelationshipCallouts
@@ -937,7 +937,7 @@ Friend Class clsMapMarkerSet
             Case enumSetMarkerStep.sms_3_CheckFloatingTopics
                 Debug.Print( "STEP - sms_3_CheckFloatingTopics - " & o_SetStack.Item( 0 ).Topic.Text )
                 o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_3_CheckRelationships
-                If CBool(o_SetStack.Item(0).Topic.Document.FloatingTopics(b_IncludeSubFloats).Count > 0) Then
+                If o_SetStack.Item(0).Topic.Document.FloatingTopics(b_IncludeSubFloats).Count > 0 Then
                     o_SetStack.Item(0).Counter1 = 0
                     o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_3_ProcFloatingTopics
                 End If
@@ -961,7 +961,7 @@ Friend Class clsMapMarkerSet
                 ' Parse callout nodes on the level
                 Debug.Print( "STEP - sms_3_CheckCalloutTopics - " & o_SetStack.Item( 0 ).Topic.Text )
                 o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_3_CheckSummaryTopic
-                If CBool(o_SetStack.Item(0).Topic.CalloutTopics(b_IncludeSubFloats).Count > 0) Then
+                If o_SetStack.Item(0).Topic.CalloutTopics(b_IncludeSubFloats).Count > 0 Then
                     o_SetStack.Item(0).Counter1 = 0
                     o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_3_ProcCalloutTopics
                 End If
@@ -982,8 +982,8 @@ Friend Class clsMapMarkerSet
                 ' Do not check filter for the boundary
                 Debug.Print( "STEP - sms_3_CheckSummaryTopic - " & o_SetStack.Item( 0 ).Topic.Text )
                 o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_3_CheckSubtopics
-                If CBool(o_SetStack.Item(0).Topic.HasBoundary) Then
-                    If CBool(o_SetStack.Item(0).Topic.Boundary.HasSummaryTopic) Then
+                If o_SetStack.Item(0).Topic.HasBoundary Then
+                    If o_SetStack.Item(0).Topic.Boundary.HasSummaryTopic Then
                         o_SetStack.Push(o_SetStack.Item(0).Topic.Boundary.SummaryTopic, _
                                         enumSetMarkerStep.sms_1_StartTopic)
                     End If
@@ -992,7 +992,7 @@ Friend Class clsMapMarkerSet
             Case enumSetMarkerStep.sms_3_CheckRelationships
                 Debug.Print( "STEP - sms_3_CheckRelationships - " & o_SetStack.Item( 0 ).Topic.Text )
                 o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_3_CheckSubtopics
-                If CBool(o_SetStack.Item(0).Topic.Document.Range(MmRange.mmRangeAllRelationships, False).Count > 0) Then
+                If o_SetStack.Item(0).Topic.Document.Range(MmRange.mmRangeAllRelationships, False).Count > 0 Then
                     o_SetStack.Item(0).Counter2 = 0
                     ' Go through the relationships
                     o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_3_CheckRelationshipCallouts
@@ -1025,7 +1025,7 @@ Friend Class clsMapMarkerSet
 
             Case enumSetMarkerStep.sms_3_CheckSubtopics
                 o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_3_UpdateTopic
-                If CBool(o_SetStack.Item(0).Topic.SubTopics(b_IncludeSubFloats).Count > 0) Then
+                If o_SetStack.Item(0).Topic.SubTopics(b_IncludeSubFloats).Count > 0 Then
                     o_SetStack.Item(0).Counter1 = 0
                     o_SetStack.Item(0).NextStep = enumSetMarkerStep.sms_3_ProcSubtopics
                 End If
@@ -1285,7 +1285,7 @@ Friend Class clsMapMarkerSet
                 For Each o_CurrTopic In m_Topic.CalloutTopics(True)
                     RemoveTreeMarkers(b_NotifyProgress, o_CurrTopic)
                 Next
-                If CBool(m_Topic.HasBoundary) Then
+                If m_Topic.HasBoundary Then
                     ' Summary topic
                     If m_Topic.Boundary.HasSummaryTopic Then _
                         RemoveTreeMarkers(b_NotifyProgress, m_Topic.Boundary.SummaryTopic)
@@ -1399,17 +1399,17 @@ Friend Class clsMapMarkerSet
         Dim o_Marker As clsMarker
 
         ' Update the hotlist markers.
-        o_HotList.Orphan(-9999, -9999, o_Topic.Topic)
+        o_HotList.Orphan(N_NoIndex, N_NoIndex, o_Topic.Topic)
         For i_Group = 0 To i__Groups - 1
             Select Case o__Groups(i_Group).Behaviour
                 Case enumManagedBehaviour.mgb_Combining, enumManagedBehaviour.mgb_OrderForwards, _
                     enumManagedBehaviour.mgb_OrderReverse, enumManagedBehaviour.mgb_Averaging
                     ' Local and exherited lists need different treatment
-                    If CBool(o__Groups(i_Group).IsMutex) Then
+                    If o__Groups(i_Group).IsMutex Then
                         If o_Exherited.Item(i_Group).IsEmpty Then
                             If Not o_Local.Item(i_Group).IsEmpty Then
                                 i_Index = o_Local.Item(i_Group).Item(0)
-                                If i_Index <> -9999 Then
+                                If i_Index <> N_NoIndex Then
                                     o_Marker = o__Groups(i_Group).Marker(i_Index)
                                     If f_CanShowTopic(i_Group, i_Index, o_Topic, o_SigList) Then
                                         ' Auto markers get two ContainsMarker checks with
@@ -1438,7 +1438,7 @@ Friend Class clsMapMarkerSet
                     Else
                         For i_IndexCounter = 0 To o_Local.Item(i_Group).Count - 1
                             i_Index = o_Local.Item(i_Group).Item(i_IndexCounter)
-                            If i_Index <> -9999 Then
+                            If i_Index <> N_NoIndex Then
                                 o_Marker = o__Groups(i_Group).Marker(i_Index)
                                 If f_CanShowTopic(i_Group, i_Index, o_Topic, o_SigList) Then
                                     If o_Marker.AutoMarkerType <> clsMarker.enumAutoMarkerType.amt_None Then
@@ -1465,7 +1465,7 @@ Friend Class clsMapMarkerSet
                     ' Only add the LOCAL hotlist
                     For i_IndexCounter = 0 To o_Local.Item(i_Group).Count - 1
                         i_Index = o_Local.Item(i_Group).Item(i_IndexCounter)
-                        If i_Index <> -9999 Then
+                        If i_Index <> N_NoIndex Then
                             If f_CanShowTopic(i_Group, i_Index, o_Topic, o_SigList) Then
                                 o_HotList.Add(i_Group, i_Index, o_Topic.Topic)
                             End If
@@ -1506,30 +1506,30 @@ Friend Class clsMapMarkerSet
         ' Dumps basic characteristics for checking.
         Dim s_Result As String = ""
         Dim b_Bad As Boolean
-        Dim o_Group As Integer
-        Dim m_Group As Integer
-        Dim o_Type As Integer
-        Dim m_Type As Integer
+        Dim i_Group1 As Integer
+        Dim i_Group2 As Integer
+        Dim i_Marker1 As Integer
+        Dim i_Marker2 As Integer
 
         b_Bad = False
         s_Result &= "Verifying unique marker signatures... "
-        For o_Group = 0 To i__Groups - 1
-            For o_Type = 0 To o__Groups(o_Group).Count - 1
-                For m_Group = 0 To i__Groups - 1
-                    For m_Type = 0 To o__Groups(m_Group).Count - 1
-                        If Not (o_Type = m_Type And o_Group = m_Group) Then
-                            If o__Groups(o_Group).Marker(o_Type).Signature(True) = o__Groups(m_Group).Marker(m_Type).Signature(True) Then
+        For i_Group1 = 0 To i__Groups - 1
+            For i_Marker1 = 0 To o__Groups(i_Group1).Count - 1
+                For i_Group2 = 0 To i__Groups - 1
+                    For i_Marker2 = 0 To o__Groups(i_Group2).Count - 1
+                        If Not (i_Marker1 = i_Marker2 And i_Group1 = i_Group2) Then
+                            If o__Groups(i_Group1).Marker(i_Marker1).Signature(True) = o__Groups(i_Group2).Marker(i_Marker2).Signature(True) Then
                                 b_Bad = True
                                 s_Result &= f_Format("%n%Duplicate marker signature %1% at G%2%/M%3% and G%4%/M%5%", _
-                                                     f_Quote(o__Groups(o_Group).Marker(o_Type).Signature(True), ""), _
-                                                     o_Group.ToString(), o_Type.ToString(), m_Group.ToString(), m_Type.ToString(), _
+                                                     f_Quote(o__Groups(i_Group1).Marker(i_Marker1).Signature(True), ""), _
+                                                     i_Group1.ToString(), i_Marker1.ToString(), i_Group2.ToString(), i_Marker2.ToString(), _
                                                      "%6%", "%7%", "%8%", "%9%")
                             End If
                         End If
-                    Next m_Type
-                Next m_Group
-            Next o_Type
-        Next o_Group
+                    Next i_Marker2
+                Next i_Group2
+            Next i_Marker1
+        Next i_Group1
         If Not b_Bad Then s_Result &= "OK"
         Return s_Result
     End Function

@@ -302,7 +302,7 @@ Friend Class clsMarker
 
         ' -9999 means the topic does not carry this marker, otherwise the marker's index is
         ' returned. Any exception from the topic also yields -9999.
-        GetPhysicalMarker = -9999
+        GetPhysicalMarker = N_NoIndex
         With o_Topic
             Try
                 Select Case e__Type
@@ -392,7 +392,7 @@ Friend Class clsMarker
                         End If
                 End Select
             Catch ex As Exception
-                GetPhysicalMarker = -9999
+                GetPhysicalMarker = N_NoIndex
             End Try
         End With
 
@@ -410,7 +410,7 @@ Friend Class clsMarker
     ''' </summary>
     Friend Function GetAutoMarker(ByVal o_Topic As clsTopicWrapper) As Integer
 
-        GetAutoMarker = -9999
+        GetAutoMarker = N_NoIndex
         If AutoMarkerType = enumAutoMarkerType.amt_None Then Exit Function
         If AutoMarkers.f_GetAutoMarkerStatus(v__ConditionFields, o_Topic, o__MarkerGroup.Type) Then
             GetAutoMarker = i__Index
@@ -557,10 +557,10 @@ Friend Class clsMarker
         s_Keywords = ""
         ' Non-empty condition strings are joined with ':'. For example, fields "a", "" and "b"
         ' give "a:b".
-        For Each s_man As AutoMarkers.structConditionField In v__ConditionFields
-            If s_man.s_StringValue.Length > 0 Then
+        For Each v_ConditionField As AutoMarkers.structConditionField In v__ConditionFields
+            If v_ConditionField.s_StringValue.Length > 0 Then
                 If s_Keywords.Length > 0 Then s_Keywords = s_Keywords & ":"
-                s_Keywords = s_Keywords & s_man.s_StringValue
+                s_Keywords = s_Keywords & v_ConditionField.s_StringValue
             End If
         Next
         Dump = Dump & f_Format(" FullName=%1% Name=%2% AutoKeyword= %3% ImageKey=%4% ", _

@@ -265,7 +265,7 @@ Friend Class clsMarkerGroup
 
     Friend ReadOnly Property Contains(ByVal i_Index As Integer) As Boolean
         Get
-            If i_Index = -9999 Then
+            If i_Index = N_NoIndex Then
                 Return False
             Else
                 Return i_Index >= 0 And i_Index <= i__Count - 1
@@ -310,7 +310,7 @@ Friend Class clsMarkerGroup
                             For i_Token = 0 To s_Token.Length - 1
                                 s_String = s_Token(i_Token)
                                 If s_String.Length > 0 Then
-                                    i_Marker = -9999
+                                    i_Marker = N_NoIndex
                                     For i_Index = 0 To i__Count - 1
                                         ' Matching ignores case. A token with no match creates a
                                         ' new marker, so the group grows while topics are scanned
@@ -320,7 +320,7 @@ Friend Class clsMarkerGroup
                                             Exit For
                                         End If
                                     Next
-                                    If i_Marker = -9999 Then
+                                    If i_Marker = N_NoIndex Then
                                         'New marker for non-marker Resource Name/Category Name...
                                         i_Marker = AddMarker(Nothing, s_String).Index
                                     End If
@@ -332,7 +332,7 @@ Friend Class clsMarkerGroup
                         b_Handled = True
                         If b_IsLegend Then Exit Sub
                         If o_Topic.HasFillColor Then
-                            i_Marker = -9999
+                            i_Marker = N_NoIndex
                             For i_Index = 0 To i__Count - 1
                                 ' The first marker holding this colour wins. An unseen colour gets
                                 ' a new marker carrying its ARGB value.
@@ -341,7 +341,7 @@ Friend Class clsMarkerGroup
                                     Exit For
                                 End If
                             Next
-                            If i_Marker = -9999 Then
+                            If i_Marker = N_NoIndex Then
                                 i_Marker = AddMarker(Nothing, f_GetMessage(80, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), o_Topic.FillColorValue).Index
                             End If
                             Call o_PhysicalLists(i__Index).Add(i_Marker)
@@ -351,14 +351,14 @@ Friend Class clsMarkerGroup
                         b_Handled = True
                         If b_IsLegend Then Exit Sub
                         If o_Topic.HasTextColor Then
-                            i_Marker = -9999
+                            i_Marker = N_NoIndex
                             For i_Index = 0 To i__Count - 1
                                 If o__Markers(i_Index).HasColor(o_Topic.TextColorValue) Then
                                     i_Marker = i_Index
                                     Exit For
                                 End If
                             Next
-                            If i_Marker = -9999 Then
+                            If i_Marker = N_NoIndex Then
                                 i_Marker = AddMarker(Nothing, f_GetMessage(80, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), o_Topic.TextColorValue).Index
                             End If
                             Call o_PhysicalLists(i__Index).Add(i_Marker)
@@ -372,7 +372,7 @@ Friend Class clsMarkerGroup
                 i_Marker = o__Markers(i_Index).GetPhysicalMarker(o_Topic, b_IsLegend)
                 ' Unmanaged groups record no physical markers. A mutex group records at most one,
                 ' the first found in marker order.
-                If i_Marker <> -9999 AndAlso e__Behaviour <> enumManagedBehaviour.mgb_Unmanaged Then
+                If i_Marker <> N_NoIndex AndAlso e__Behaviour <> enumManagedBehaviour.mgb_Unmanaged Then
                     Call o_PhysicalLists(i__Index).Add(i_Marker)
                     If b__IsMutex Then Exit For
                 End If
@@ -405,7 +405,7 @@ Friend Class clsMarkerGroup
                 With o__Markers(i_Index)
                     If Not .AutoMarkerType = clsMarker.enumAutoMarkerType.amt_None Then
                         i_Marker = o__Markers(i_Index).GetAutoMarker(o_Topic)
-                        If i_Marker <> -9999 Then
+                        If i_Marker <> N_NoIndex Then
                             'Add the marker index to the autos list of the group...
                             Call o_AutoLists(i__Index).Add(i_Marker)
                             'If mutually exclusive, and more then one marker...
@@ -562,7 +562,7 @@ Friend Class clsMarkerGroup
             ' to -9999, the same "no marker" value used throughout this class.
             If e_Continue <> enumExtendedBoolean.exb_False Then
                 For i_Entry As Integer = 0 To o_Current(i__Index).Count - 1
-                    If o_Current(i__Index)(i_Entry) = i_MarkerIndex Then o_Current(i__Index)(i_Entry) = -9999
+                    If o_Current(i__Index)(i_Entry) = i_MarkerIndex Then o_Current(i__Index)(i_Entry) = N_NoIndex
                 Next
             End If
         End If

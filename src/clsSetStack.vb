@@ -147,7 +147,7 @@ Friend Class clsSetStack
         '  Implements garbage collection.
 
         '---  Destroy the contained entries
-        For i_Ptr = 0 To i__Size - 1 Step 1
+        For i_Ptr = 0 To i__Size - 1
             p_DestroyItem(o__Items(i_Ptr))
         Next i_Ptr
         '---  Remove the stack itself

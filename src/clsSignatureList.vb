@@ -19,7 +19,7 @@ Friend Class clsSignatureList
 
         '---  Get rid of all signatures
         Dim i_Ptr As Integer
-        For i_Ptr = 0 To i__Count - 1 Step 1
+        For i_Ptr = 0 To i__Count - 1
             o__Signatures(i_Ptr) = Nothing
         Next i_Ptr
 
@@ -93,7 +93,7 @@ Friend Class clsSignatureList
                 ReDim o__Signatures(i__Count - 1)
 
                 '---  Create backing store for signatures
-                For i_Ptr = 0 To i__Count - 1 Step 1
+                For i_Ptr = 0 To i__Count - 1
                     b_IsAutoMarker = False
                     s_Marker = a_Markers(i_Ptr)
                     If s_Marker.EndsWith("$$") Then
@@ -145,7 +145,7 @@ Friend Class clsSignatureList
         i_Ptr = f_ContainsMarker(s_Signature)
         ContainsMarker = False
 
-        If i_Ptr = -9999 Then
+        If i_Ptr = N_NoIndex Then
             '---  Signature not on the signature list
         Else
             If b_ObserveAutoMarker Then
@@ -170,7 +170,7 @@ Friend Class clsSignatureList
         ContainsSavedMarker = False
 
         '---  Only return True if the signature on record is not targetted for abandonment
-        If i_Ptr = -9999 Then
+        If i_Ptr = N_NoIndex Then
             '---  Signature not on the signature list
         Else
             ' Abandoned entries count as absent here, unlike in ContainsMarker.
@@ -193,8 +193,8 @@ Friend Class clsSignatureList
         Dim i_HitPtr As Integer
 
         '---  Locate the given item
-        i_HitPtr = -9999
-        For i_Ptr = 0 To i__Count - 1 Step 1
+        i_HitPtr = N_NoIndex
+        For i_Ptr = 0 To i__Count - 1
             If o__Signatures(i_Ptr).Text = s_Signature Then
                 i_HitPtr = i_Ptr
                 Exit For
@@ -214,7 +214,7 @@ Friend Class clsSignatureList
         ' An existing entry is only renewed and keeps its IsAutoMarker flag; a new entry is
         ' appended as not abandoned.
         i_InsertPtr = f_ContainsMarker(s_NewSignature)
-        If i_InsertPtr = -9999 Then
+        If i_InsertPtr = N_NoIndex Then
             '---  New marker
             i_InsertPtr = i__Count
             ReDim Preserve o__Signatures(i_InsertPtr)
@@ -233,25 +233,25 @@ Friend Class clsSignatureList
 
         ' Every entry whose text starts with s_GroupBase belongs to the group, and an empty
         ' s_GroupBase matches all entries.
-        Dim i_UpdatePtr As Boolean
+        Dim b_Updated As Boolean
         Dim i_Ptr As Integer
 
         '---  Initialize
         If s_NewSignature.Length = 0 Then
             '---  All signatures for a given marker must be taken out
-            i_UpdatePtr = True
+            b_Updated = True
         Else
             '---  We update an existing marker
-            i_UpdatePtr = False
+            b_Updated = False
         End If
 
-        For i_Ptr = 0 To i__Count - 1 Step 1
+        For i_Ptr = 0 To i__Count - 1
             ' The first group entry takes the new text. Once the flag is set, later group entries
             ' are abandoned. Example: entries "0001a" and "0001b" updated to "0001c" with base
             ' "0001" become "0001c" and abandoned "0001b".
             If o__Signatures(i_Ptr).Text.StartsWith(s_GroupBase) Then
                 '---  There can only be one marker per group
-                If i_UpdatePtr Then
+                If b_Updated Then
                     '---  Eliminate the detail
                     o__Signatures(i_Ptr).Abandon = True
                 Else
@@ -260,7 +260,7 @@ Friend Class clsSignatureList
                     o__Signatures(i_Ptr).IsAutoMarker = b_IsAutoMarker
                     o__Signatures(i_Ptr).Abandon = False
                     '---  We have updated a signature
-                    i_UpdatePtr = True
+                    b_Updated = True
                 End If
 
             End If
@@ -270,7 +270,7 @@ Friend Class clsSignatureList
         '---  Add the updated signature if we didn't already find it earlier
         '     Only add a signature if one hasn't been updated and if it is not
         '     already in there with b_AbandonSelected = True
-        If Not i_UpdatePtr Then
+        If Not b_Updated Then
             '---  We update anyway since we may have found a pre-existing value
             i_Ptr = i__Count
             ReDim Preserve o__Signatures(i_Ptr)
@@ -293,7 +293,7 @@ Friend Class clsSignatureList
         ' Rebuilds from non-abandoned entries in list order and re-adds "$$" for auto markers.
         ' Example: A (auto), B (abandoned), C gives "A$$,C".
         If i__Count > 0 Then
-            For i_Ptr = 0 To i__Count - 1 Step 1
+            For i_Ptr = 0 To i__Count - 1
                 '---  The actual coding of the topic signature
                 If Not o__Signatures(i_Ptr).Abandon Then
                     If s_TopicSig.Length > 0 Then
@@ -350,7 +350,7 @@ Friend Class clsSignatureList
 
         s_Lead = ""
         If b_Extended And i__Count > 0 Then
-            For i_Ptr = 0 To i__Count - 1 Step 1
+            For i_Ptr = 0 To i__Count - 1
                 s_Lead += Commons.f_Format(s_Format2, s_Prefix, i_Ptr.ToString, o__Signatures(i_Ptr).Text, o__Signatures(i_Ptr).Abandon.ToString, "%5%", "%6%", "%7%", "%8%", "%9%")
             Next i_Ptr
         Else

@@ -45,7 +45,7 @@ Friend Class clsTopicPile
         Dim i_Ptr As Integer
 
         '---  Remove all items
-        For i_Ptr = 0 To i__Alloc - 1 Step 1
+        For i_Ptr = 0 To i__Alloc - 1
             f_Remove(i_Ptr)
         Next i_Ptr
 
@@ -107,7 +107,7 @@ Friend Class clsTopicPile
         Dim i_Ptr As Integer
 
         '---  Try to find a free slot
-        For i_Ptr = 0 To i__Alloc - 1 Step 1
+        For i_Ptr = 0 To i__Alloc - 1
             If m__Topics(i_Ptr) Is Nothing Then
                 i_FreePtr = i_Ptr
                 Exit For
@@ -149,7 +149,7 @@ Friend Class clsTopicPile
         Dim i_HitPtr As Integer = -1
 
         '---  Locate the given item
-        For i_Ptr = 0 To i__Alloc - 1 Step 1
+        For i_Ptr = 0 To i__Alloc - 1
             ' Reference comparison; a Nothing argument matches the first empty slot, if there is
             ' one.
             If m__Topics(i_Ptr) Is m_Topic Then
@@ -174,7 +174,7 @@ Friend Class clsTopicPile
         s_Line += vbNewLine & i__Alloc.ToString & " slots allocated"
 
         '---  List the topics
-        For i_Ptr = 0 To i__Alloc - 1 Step 1
+        For i_Ptr = 0 To i__Alloc - 1
             ' Empty gaps left by Remove are skipped.
             If m__Topics(i_Ptr) IsNot Nothing Then
                 s_Line += vbNewLine & Commons.f_Quote(Utilities.f_CleanTopicText(m__Topics(i_Ptr).Text), "")

@@ -137,7 +137,7 @@ Friend Class clsTopicPool
         ReDim m_Topics(i__Count - 1)
 
         '---  Copy the primary topics, remove items out of scope
-        For i_Ptr = 0 To i__Slots - 1 Step 1
+        For i_Ptr = 0 To i__Slots - 1
             With o__Items(i_Ptr)
                 If .m_PrimaryObject IsNot Nothing Then
                     ' Entries whose primary object is not a topic are neither returned nor
@@ -209,7 +209,7 @@ Friend Class clsTopicPool
 
         If i__Count < i__Slots Then
             '---  We have room to work with
-            For i_Ptr = 0 To i__Slots - 1 Step 1
+            For i_Ptr = 0 To i__Slots - 1
                 If o__Items(i_Ptr).m_PrimaryObject Is Nothing Then
                     '---  Found a free slot
                     i_Slot = i_Ptr
@@ -222,7 +222,7 @@ Friend Class clsTopicPool
             i_Slot = i__Slots
             i__Slots += N_AllocSize
             ReDim Preserve o__Items(i__Slots - 1)
-            For i_Ptr = i_Slot To i__Slots - 1 Step 1
+            For i_Ptr = i_Slot To i__Slots - 1
                 p_Clear(i_Ptr)
             Next i_Ptr
 
@@ -244,7 +244,7 @@ Friend Class clsTopicPool
         '---  Locate the given item
         i_HitPtr = -1
         If m_PrimaryObject IsNot Nothing Then
-            For i_Ptr = 0 To i__Slots - 1 Step 1
+            For i_Ptr = 0 To i__Slots - 1
                 ' Reference comparison; a Nothing argument returns -1 without scanning, so free
                 ' slots never match.
                 If m_PrimaryObject Is o__Items(i_Ptr).m_PrimaryObject Then
@@ -277,7 +277,7 @@ Friend Class clsTopicPool
         Else
 
             '---  Chuck out structures that are too old
-            For i_Ptr = 0 To i__Slots - 1 Step 1
+            For i_Ptr = 0 To i__Slots - 1
 
                 '---  Only interested in slots in use
                 If o__Items(i_Ptr).m_PrimaryObject Is Nothing Then
@@ -306,7 +306,7 @@ Friend Class clsTopicPool
 
         Dim i_Ptr As Integer
 
-        For i_Ptr = 0 To i__Slots - 1 Step 1
+        For i_Ptr = 0 To i__Slots - 1
             p_Clear(i_Ptr)
         Next i_Ptr
 
@@ -346,7 +346,7 @@ Friend Class clsTopicPool
                                  s_Caption, i__Slots.ToString, i__Count.ToString, k__Keep.ToString, "%5%", "%6%", "%7%", "%8%", "%9%")
 
         '---  Retrieve data
-        For i_Ptr = 0 To i__Slots - 1 Step 1
+        For i_Ptr = 0 To i__Slots - 1
             With o__Items(i_Ptr)
                 If .m_PrimaryObject Is Nothing Then
                     '---  No primary topic recorded in this field
