@@ -102,7 +102,7 @@ Friend ReadOnly Property FYearHighestIndex() As Integer
                 ReDim Preserve i__FYearDays(i__FYearCount)
                 ReDim Preserve i__FYearMonths(i__FYearCount)
                 s__FYearNames(i__FYearCount) = s_Array(i_Index + 0)
-                i__FYearMonths(i__FYearCount) = f_ToInt(s_Array(i_Index + 1), 1, N_NullDateMonth)
+                i__FYearMonths(i__FYearCount) = f_ToInt(s_Array(i_Index + 1), 1, 12)
                 ' The day is checked only against 1 to 31, not against the length of its month.
                 i__FYearDays(i__FYearCount) = f_ToInt(s_Array(i_Index + 2), 1, 31)
                 i__FYearCount = i__FYearCount + 1
@@ -647,7 +647,7 @@ Private Function f_FQuarterStart() As Date
         ' quarter start, so it lands on the quarter that holds today. With a fiscal year from the
         ' 1st of April and today the 10th of February it goes April, July, October, January; the
         ' following April is later than today, so the result is the 1st of January.
-        For i_Quarter = N_MonthsInQuarter + 1 To 1 Step -1
+        For i_Quarter = 4 To 1 Step -1
             If Today() >= d_Date.AddMonths(N_MonthsInQuarter) Then
                 d_Date = d_Date.AddMonths(N_MonthsInQuarter)
             End If

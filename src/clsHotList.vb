@@ -206,7 +206,7 @@ Friend Class clsHotList
 
 
     'Orphan all the nodes
-    Orphan(-9999, -9999, Nothing)
+    Orphan(N_NoIndex, N_NoIndex, Nothing)
 
     'Reset the empty nodes state and clear the treeview
     e__ShowEmptyNodes = enumOptionalNodesStatus.ons_Hidden
@@ -226,8 +226,8 @@ Friend Class clsHotList
   '                                                       marker referring to the
   '                                                       specified topic
 
-  Friend Sub Orphan(Optional ByVal i_GroupIndex As Integer = -9999, _
-                    Optional ByVal i_MarkerIndex As Integer = -9999, _
+  Friend Sub Orphan(Optional ByVal i_GroupIndex As Integer = N_NoIndex, _
+                    Optional ByVal i_MarkerIndex As Integer = N_NoIndex, _
                     Optional ByVal m_Topic As Mindjet.MindManager.Interop.Topic = Nothing)
 
 
@@ -284,8 +284,8 @@ Friend Class clsHotList
 
   Friend Function Contains(ByRef o_HotListItem As clsHotListItem, _
                            ByVal b_IncludeOrphaned As Boolean, _
-                           Optional ByVal i_GroupIndex As Integer = -9999, _
-                           Optional ByVal i_MarkerIndex As Integer = -9999, _
+                           Optional ByVal i_GroupIndex As Integer = N_NoIndex, _
+                           Optional ByVal i_MarkerIndex As Integer = N_NoIndex, _
                            Optional ByVal m_Topic As Mindjet.MindManager.Interop.Topic = Nothing) _
                         As Boolean
 
@@ -553,13 +553,13 @@ Friend Class clsHotListItem
   ' Group-related data:
   ' i_GroupIndex    Index of group in markers.ini
   '
-  Private i__GroupIndex As Integer = -9999
+  Private i__GroupIndex As Integer = N_NoIndex
 
   '
   ' Marker-related data:
   ' i_MarkerIndex   Index of marker in markers.ini
   '
-  Private i__MarkerIndex As Integer = -9999
+  Private i__MarkerIndex As Integer = N_NoIndex
 
   '
   ' Topic-related data:
@@ -718,8 +718,8 @@ Friend Class clsHotListItem
   ''' -9999 matches any group or marker, and a Nothing topic matches any topic. A given topic is
   ''' compared by reference with Is.
   ''' </summary>
-  Friend Function Contains(Optional ByVal i_GroupIndex As Integer = -9999, _
-                           Optional ByVal i_MarkerIndex As Integer = -9999, _
+  Friend Function Contains(Optional ByVal i_GroupIndex As Integer = N_NoIndex, _
+                           Optional ByVal i_MarkerIndex As Integer = N_NoIndex, _
                            Optional ByVal m_Topic As Mindjet.MindManager.Interop.Topic = Nothing) _
                As Boolean
 
@@ -727,8 +727,8 @@ Friend Class clsHotListItem
     Contains = False
 
     'Check if the currently loaded info is compatible with specified data
-    If (i_GroupIndex = -9999 Or i_GroupIndex = Me.i__GroupIndex) AndAlso _
-       (i_MarkerIndex = -9999 Or i_MarkerIndex = Me.i__MarkerIndex) Then
+    If (i_GroupIndex = N_NoIndex Or i_GroupIndex = Me.i__GroupIndex) AndAlso _
+       (i_MarkerIndex = N_NoIndex Or i_MarkerIndex = Me.i__MarkerIndex) Then
 
       Contains = ((m_Topic Is Nothing) Or (m_Topic Is Me.m__Topic))
 

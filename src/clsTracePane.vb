@@ -320,11 +320,11 @@ Friend Class clsTracePane
     ' Merging first puts the pending line, with its repeat count, into the clipboard text. A
     ' following identical message then starts a new line instead of folding into it.
     p_MergeLastMsg()
-    Clipboard.SetData(CStr(DataFormats.Text), sb__TraceText.ToString)
+    Clipboard.SetData(DataFormats.Text, sb__TraceText.ToString)
     If Not b_Silent Then Utilities.f_MessageBox(Utilities.f_GetMessage(264, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), MsgBoxStyle.Information)
   End Sub
 
-  Friend Sub Report(ByVal i_TraceLevel As enumTraceLevel, _
+  Friend Sub Report(ByVal e_TraceLevel As enumTraceLevel, _
                     Optional ByVal e_Report As enumTraceReports = enumTraceReports.trr_Undefined, _
                     Optional ByVal s_Report As String = "")
     Dim i As Integer
@@ -371,13 +371,13 @@ Friend Class clsTracePane
         For Each i In [Enum].GetValues(GetType(enumTraceReports))
           If i <> 0 Then Commons.p_AppendLine(s, Format(i, "000") & " = " & Commons.f_CleanEnumName([Enum].GetName(GetType(enumTraceReports), i), False))
         Next
-        Utilities.p_Trace(i_TraceLevel, Commons.f_Indent(s), False)
+        Utilities.p_Trace(e_TraceLevel, Commons.f_Indent(s), False)
 
       Case enumTraceReports.trr_Mark
         p_Mark()
 
       Case enumTraceReports.trr_ReportRegistry
-        Utilities.p_Trace(i_TraceLevel, f_ReportRegistry, False)
+        Utilities.p_Trace(e_TraceLevel, f_ReportRegistry, False)
 
       Case enumTraceReports.trr_ReportWatchFlags
         s = "Watch flags report"
@@ -386,10 +386,10 @@ Friend Class clsTracePane
           e = CType(i, enumWatchFlags)
           s = Commons.f_Append(s, vbCrLf, Commons.f_CleanEnumName(e.ToString, False) & " = " & WatchFlag(e).ToString)
         Next
-        Utilities.p_Trace(i_TraceLevel, s, False)
+        Utilities.p_Trace(e_TraceLevel, s, False)
 
       Case enumTraceReports.trr_ReportDotNet
-        Utilities.p_DotNetReport(i_TraceLevel)
+        Utilities.p_DotNetReport(e_TraceLevel)
 
       Case enumTraceReports.trr_WatchEvents
         WatchFlag(enumWatchFlags.twf_Events) = Not WatchFlag(enumWatchFlags.twf_Events)
@@ -397,46 +397,46 @@ Friend Class clsTracePane
         WatchFlag(enumWatchFlags.twf_MapUpdates) = Not WatchFlag(enumWatchFlags.twf_MapUpdates)
 
       Case enumTraceReports.trr_ReportMaps
-        Utilities.p_Trace(i_TraceLevel, o_Maps.Dump("", True), False)
+        Utilities.p_Trace(e_TraceLevel, o_Maps.Dump("", True), False)
 
       Case enumTraceReports.trr_ReportMapMarkerSet
         If o_Maps.HasValidMap Then
           ' Outside ActiveMode, the marker set is loaded before it is dumped.
           If Not o_Maps.ActiveMode Then o_Maps.ActiveMap.ManagedMarkerSet.LoadSettingsAndMarkers(True, True)
-          Utilities.p_Trace(i_TraceLevel, Commons.f_Format("%n%%1%%n%%2%%n%%1%", "------------------------", o_Maps.ActiveMap.ManagedMarkerSet.Dump("", True), "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
-          Utilities.p_Trace(i_TraceLevel, o_Maps.ActiveMap.ManagedMarkerSet.Check, False)
+          Utilities.p_Trace(e_TraceLevel, Commons.f_Format("%n%%1%%n%%2%%n%%1%", "------------------------", o_Maps.ActiveMap.ManagedMarkerSet.Dump("", True), "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+          Utilities.p_Trace(e_TraceLevel, o_Maps.ActiveMap.ManagedMarkerSet.Check, False)
         Else
-          Utilities.p_Trace(i_TraceLevel, "No document open", False)
+          Utilities.p_Trace(e_TraceLevel, "No document open", False)
         End If
 
       Case enumTraceReports.trr_ReportCustomIcons
         If o_Maps.HasValidMap Then
-          Utilities.p_Trace(i_TraceLevel, o_Maps.ActiveMap.CustomIcons.Dump("", True), False)
+          Utilities.p_Trace(e_TraceLevel, o_Maps.ActiveMap.CustomIcons.Dump("", True), False)
         End If
 
       Case enumTraceReports.trr_ReportHotList
         If o_Maps.HasValidMap Then
-          Utilities.p_Trace(i_TraceLevel, o_Maps.ActiveMap.HotList.Dump("", True), False)
+          Utilities.p_Trace(e_TraceLevel, o_Maps.ActiveMap.HotList.Dump("", True), False)
         End If
 
       Case enumTraceReports.trr_ReportTreeView
         If o_HotListPane IsNot Nothing Then
-          Utilities.p_Trace(i_TraceLevel, o_HotListPane.Dump("", True), False)
+          Utilities.p_Trace(e_TraceLevel, o_HotListPane.Dump("", True), False)
         End If
 
       Case enumTraceReports.trr_ReportOptions
         If o_Options IsNot Nothing Then
-          Utilities.p_Trace(i_TraceLevel, o_Options.Dump("Option settings", True), False)
+          Utilities.p_Trace(e_TraceLevel, o_Options.Dump("Option settings", True), False)
         End If
 
       Case enumTraceReports.trr_ReportLicense
           If o_Options IsNot Nothing Then
-              Utilities.p_Trace(i_TraceLevel, o_Options.License.Dump("License key", True), False)
+              Utilities.p_Trace(e_TraceLevel, o_Options.License.Dump("License key", True), False)
           End If
 
       Case enumTraceReports.trr_ReportCalendar
           AutoMarkers.p_RefreshCalendar()
-          Utilities.p_Trace(i_TraceLevel, o_Calendar.Dump("Current calendar"), False)
+          Utilities.p_Trace(e_TraceLevel, o_Calendar.Dump("Current calendar"), False)
 
       Case enumTraceReports.trr_ReportSelectedTopics, enumTraceReports.trr_ReportSelectedTopicsExtended
           If Utilities.f_IsDocumentActive() Then
@@ -446,9 +446,9 @@ Friend Class clsTracePane
                       o_Topic = DirectCast(m_MindManager.ActiveDocument.Selection.Item(i), Topic)
                       With New clsSignatureList(o_Topic)
                           If .Count > 0 Then
-                              Utilities.p_Trace(i_TraceLevel, .Dump("", (e_Report = enumTraceReports.trr_ReportSelectedTopicsExtended)), False)
+                              Utilities.p_Trace(e_TraceLevel, .Dump("", (e_Report = enumTraceReports.trr_ReportSelectedTopicsExtended)), False)
                           Else
-                              Utilities.p_Trace(i_TraceLevel, Commons.f_Format("Topic %1% is not signed", Commons.f_Quote(Utilities.f_CleanTopicText(o_Topic.Text), ""), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+                              Utilities.p_Trace(e_TraceLevel, Commons.f_Format("Topic %1% is not signed", Commons.f_Quote(Utilities.f_CleanTopicText(o_Topic.Text), ""), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
                           End If
                       End With
                   End If
@@ -461,7 +461,7 @@ Friend Class clsTracePane
                   If .Selection.Count > 0 Then
                       If .Selection.PrimaryObject.Type = MmDocumentObjectType.mmDocumentObjectTopic Then
                           With New clsTopicWrapper(.Selection.PrimaryTopic, False)
-                              Utilities.p_Trace(i_TraceLevel, .Dump(), False)
+                              Utilities.p_Trace(e_TraceLevel, .Dump(), False)
                           End With
                       End If
                   End If
@@ -475,7 +475,7 @@ Friend Class clsTracePane
           If o_PerUserInit IsNot Nothing Then o_PerUserInit.Uninstall()
 
       Case enumTraceReports.trr_PerUserReport
-          ' Always traced at trl_Debug, whatever i_TraceLevel was passed.
+          ' Always traced at trl_Debug, whatever e_TraceLevel was passed.
           If o_PerUserInit IsNot Nothing Then Utilities.p_Trace(enumTraceLevel.trl_Debug, o_PerUserInit.InitialisationLog, False)
 
     End Select

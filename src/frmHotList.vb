@@ -485,7 +485,7 @@ Friend Class frmHotList
         ' Returns : string of debug text
         '
         Dim o_GroupNode As TreeNode = Nothing
-        Dim o_MapNode As TreeNode = Nothing
+        Dim o_MarkerNode As TreeNode = Nothing
         Dim o_TopicNode As TreeNode = Nothing
         Dim s_Dump As String = ""
 
@@ -507,16 +507,16 @@ Friend Class frmHotList
                                        o_GroupNode.Nodes.Count.ToString _
                                        )
 
-                    For Each o_MapNode In o_GroupNode.Nodes
+                    For Each o_MarkerNode In o_GroupNode.Nodes
                         s_Dump &= f_Format("%n%%1%Marker Node: Index=%2%, Name=<%3%>, Text=<%4%>, %5% Nodes", _
                                                             s_Prefix & "  ", _
-                                                            o_MapNode.Index.ToString, _
-                                                            o_MapNode.Name, _
-                                                            o_MapNode.Text, _
-                                                            o_MapNode.Nodes.Count.ToString _
+                                                            o_MarkerNode.Index.ToString, _
+                                                            o_MarkerNode.Name, _
+                                                            o_MarkerNode.Text, _
+                                                            o_MarkerNode.Nodes.Count.ToString _
                                                             )
 
-                        For Each o_TopicNode In o_MapNode.Nodes
+                        For Each o_TopicNode In o_MarkerNode.Nodes
                             s_Dump &= f_Format("%n%%1%Topic Node: Index=%2%, Name=<%3%>, Text=<%4%>", _
                                                 s_Prefix & "   ", _
                                                 o_TopicNode.Index.ToString, _
@@ -539,7 +539,7 @@ Friend Class frmHotList
 
         ' On an error the dump built so far is still returned after the error has been handled.
         o_TopicNode = Nothing
-        o_MapNode = Nothing
+        o_MarkerNode = Nothing
         o_GroupNode = Nothing
 
         Return (s_Dump)
