@@ -559,7 +559,7 @@ Friend Class clsOptions
         b_IsValid = True
     End Sub
     Private Sub p_OptionPane_Submit(ByVal m_OptionPane As OptionPane) Handles m__OptionPane.Submit
-        Dim b__RibbonChanged As Boolean = False
+        Dim b_RibbonChanged As Boolean = False
         With o__frmOptions
             ' While the splash is forced, the box shows checked and is disabled, so the user's own
             ' preference is kept as it was.
@@ -572,7 +572,7 @@ Friend Class clsOptions
             ' setting actually changed.
             If RibbonShortcuts <> .chkRibbonShortcuts.Checked Then
                 RibbonShortcuts = .chkRibbonShortcuts.Checked
-                b__RibbonChanged = True
+                b_RibbonChanged = True
             End If
 
             FYearIndex = .cboFYStart.SelectedIndex
@@ -587,7 +587,7 @@ Friend Class clsOptions
             End Select
         End With
         ' The rebuild runs after every option has been saved.
-        If b__RibbonChanged Then p_CreateTabGroup()
+        If b_RibbonChanged Then p_CreateTabGroup()
     End Sub
 
     Private o__picConfigure As Bitmap = Nothing

@@ -187,9 +187,9 @@ Friend Class clsPerUserInit
     p_Log(clsTracePane.enumTraceLevel.trl_Debug, _
           f_Format("Checking for MindManager initialisation"))
     '
-    If f_MMDirectoryExists(CType(7, MmDirectory), True) Then
-      If f_MMDirectoryExists(CType(9, MmDirectory), True) Then
-        If f_MMDirectoryExists(CType(4, MmDirectory), True) Then
+    If f_MMDirectoryExists(MmDirectory.mmDirectoryIcons, True) Then
+      If f_MMDirectoryExists(MmDirectory.mmDirectoryMarkers, True) Then
+        If f_MMDirectoryExists(MmDirectory.mmDirectoryTemplates, True) Then
           '
           b_Checked = True
           '
@@ -375,21 +375,21 @@ Friend Class clsPerUserInit
       '-------------------------------------------------------------------------
       '
       b_Complete = b_Complete And f_CopyToLibrary(
-                   CType(6, MmDirectory), b_Installing)
+                   MmDirectory.mmDirectoryStyles, b_Installing)
       b_Complete = b_Complete And f_CopyToLibrary(
-                   CType(7, MmDirectory), b_Installing)
+                   MmDirectory.mmDirectoryIcons, b_Installing)
       b_Complete = b_Complete And f_CopyToLibrary(
-                   CType(5, MmDirectory), b_Installing)
+                   MmDirectory.mmDirectoryMapParts, b_Installing)
       b_Complete = b_Complete And f_CopyToLibrary(
-                   CType(11, MmDirectory), b_Installing)
+                   MmDirectory.mmDirectoryMacros, b_Installing)
       b_Complete = b_Complete And f_CopyToLibrary(
-                   CType(9, MmDirectory), b_Installing)
+                   MmDirectory.mmDirectoryMarkers, b_Installing)
       b_Complete = b_Complete And f_CopyToLibrary(
-                   CType(8, MmDirectory), b_Installing)
+                   MmDirectory.mmDirectoryImages, b_Installing)
       b_Complete = b_Complete And f_CopyToLibrary(
-                   CType(10, MmDirectory), b_Installing)
+                   MmDirectory.mmDirectoryBackgrounds, b_Installing)
       b_Complete = b_Complete And f_CopyToLibrary(
-                   CType(4, MmDirectory), b_Installing)
+                   MmDirectory.mmDirectoryTemplates, b_Installing)
       '
       If b_Installing Then
         '
@@ -708,7 +708,7 @@ Friend Class clsPerUserInit
     Dim s_DestinationDir As String
     '
     s_DestinationDir = f_DestLibraySubDir( _
-                       CType(4, MmDirectory), True)
+                       MmDirectory.mmDirectoryTemplates, True)
     o_TemplateMaps = New FileInfo() {}
     o_TemplateMap = Nothing
     '
@@ -770,13 +770,13 @@ Friend Class clsPerUserInit
               s_MapFavoriteKeyName = s_MapFavoriteKeyName.Trim
               '
               If s_MapFavoriteKeyName.StartsWith(T_MapFavoriteKeyNamePreamble) _
-                 And s_MapFavoriteKeyName.EndsWith(")") Then
+                 And s_MapFavoriteKeyName.EndsWith(T_MapFavoriteKeyNamePostamble) Then
                 '
                 s_MapFavoriteKeyName = s_MapFavoriteKeyName.Substring( _
                                        T_MapFavoriteKeyNamePreamble.Length, _
                                        s_MapFavoriteKeyName.Length - _
                                        T_MapFavoriteKeyNamePreamble.Length - _
-                                       ")".Length)
+                                       T_MapFavoriteKeyNamePostamble.Length)
                 '
                 If IsNumeric(s_MapFavoriteKeyName) Then
                   '
@@ -793,7 +793,7 @@ Friend Class clsPerUserInit
             p_Log(clsTracePane.enumTraceLevel.trl_Debug, f_Format( _
                   "Next available map favorites key is %1%%2%%3%", _
                   T_MapFavoriteKeyNamePreamble, Format(i_NextFavorite, "000"), _
-                  ")"))
+                  T_MapFavoriteKeyNamePostamble))
             '
             For Each o_TemplateMap In o_TemplateMaps
               '
@@ -818,7 +818,7 @@ Friend Class clsPerUserInit
                 '
                 s_MapFavoriteKeyName = f_Format("%1%%2%%3%", _
                                                 T_MapFavoriteKeyNamePreamble, _
-                                                Format(i_NextFavorite, "000"), ")")
+                                                Format(i_NextFavorite, "000"), T_MapFavoriteKeyNamePostamble)
                 '
                 s_Activity = "creating new key for favorite template map"
                 o_MapFavoriteKey = o_MapFavoritesKey.CreateSubKey( _

@@ -76,7 +76,7 @@ Public Class frmSplash
     Dim m_Left As Integer = 0
     Dim m_PageWidth As Integer
     Dim m_ProperWidth As Integer
-    Dim m_Height As Integer
+    Dim m_ButtonWidth As Integer
     Dim m_Size As Size
     Dim m_3rdWidth As Integer
     Dim mb_EnterVisible As Boolean
@@ -113,7 +113,7 @@ Public Class frmSplash
       m_PageWidth = .picSplashTitle.Left + .picSplashTitle.Width + 20
       ' The panel is at least 400 wide. A title image 306 wide at left 20 gives 346, which is
       ' raised to 400.
-      m_PageWidth = Commons.f_HigherOf(m_PageWidth, CInt(400))
+      m_PageWidth = Commons.f_HigherOf(m_PageWidth, 400)
       m_Size.Width = m_PageWidth
       m_Size.Height = m_Top
       .panelSplash.ClientSize = m_Size
@@ -183,26 +183,26 @@ Public Class frmSplash
       m_Top = Me.chkShowSplash.Top + Me.chkShowSplash.Height + 10
 
       ' Calculate button width.
-      m_Height = CInt((m_ProperWidth - 50) / 4)
+      m_ButtonWidth = CInt((m_ProperWidth - 50) / 4)
       ' Locate Help Button and size it.
       Me.btnHelp.Top = m_Top
       Me.btnHelp.Height = 24
-      Me.btnHelp.Width = m_Height
+      Me.btnHelp.Width = m_ButtonWidth
       Me.btnHelp.Left = Me.chkShowSplash.Left
       ' Locate Purchase Button and size it.
       Me.btnPurchase.Top = m_Top
       Me.btnPurchase.Height = 24
-      Me.btnPurchase.Width = m_Height
+      Me.btnPurchase.Width = m_ButtonWidth
       Me.btnPurchase.Left = Me.btnHelp.Left + Me.btnHelp.Width + 10
       ' Locate Support Button and size it.
       Me.btnSupport.Top = m_Top
       Me.btnSupport.Height = 24
-      Me.btnSupport.Width = m_Height
+      Me.btnSupport.Width = m_ButtonWidth
       Me.btnSupport.Left = Me.btnPurchase.Left + Me.btnPurchase.Width + 10
       ' Locate Continue button and size it.
       Me.btnContinue.Top = m_Top
       Me.btnContinue.Height = 24
-      Me.btnContinue.Width = m_Height
+      Me.btnContinue.Width = m_ButtonWidth
       Me.btnContinue.Left = Me.btnSupport.Left + Me.btnSupport.Width + 10
       m_Top = Me.btnContinue.Top + Me.btnContinue.Height + 10
       ' Adds 10 margin on each side of the panel.
