@@ -456,7 +456,7 @@ Friend Class frmConfig
         Dim e_Type As MindJet.MindManager.Interop.MmMapMarkerGroupType
         For Each e_Type In Utilities.e_GroupTypeOrder
             Select Case e_Type
-                Case Is = CType(8, MindJet.MindManager.Interop.MmMapMarkerGroupType)
+                Case Is = MindJet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker
                     p_AddGroupType(Me.m__Document.MapMarkerGroups, e_Type, False)
                 Case Else
                     p_AddGroupType(Me.m__Document.MapMarkerGroups, e_Type, True)
@@ -660,13 +660,13 @@ Friend Class frmConfig
             Select Case Me.e__Type
                 ' Groups of these types get a disabled mutex checkbox, which still shows the map's
                 ' value.
-                Case Is = CType(1, MindJet.MindManager.Interop.MmMapMarkerGroupType), _
-                            CType(2, MindJet.MindManager.Interop.MmMapMarkerGroupType), _
-                            CType(3, MindJet.MindManager.Interop.MmMapMarkerGroupType), _
-                            CType(4, MindJet.MindManager.Interop.MmMapMarkerGroupType), _
-                            CType(5, MindJet.MindManager.Interop.MmMapMarkerGroupType), _
-                            CType(7, MindJet.MindManager.Interop.MmMapMarkerGroupType), _
-                            CType(10, MindJet.MindManager.Interop.MmMapMarkerGroupType)
+                Case Is = MindJet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor, _
+                            MindJet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor, _
+                            MindJet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority, _
+                            MindJet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage, _
+                            MindJet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeResource, _
+                            MindJet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTag, _
+                            MindJet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel
 
                     Me.o__MutexCheck.Enabled = False
                 Case Else
@@ -712,7 +712,7 @@ Friend Class frmConfig
         Friend Sub UnloadToDocument()
             Dim b_WasReadOnly As Boolean = False
 
-            If Me.m__Group.Type = CType(6, Mindjet.MindManager.Interop.MmMapMarkerGroupType) Then
+            If Me.m__Group.Type = Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon Then
                 b_WasReadOnly = Me.m__Group.ReadOnly
 
                 'lift read-only state while writing, restore it afterwards

@@ -41,7 +41,7 @@ Friend Class frmImportMarker
     Private Sub p_MyHelp()
         Ribbon.p_HelpCommand(Utilities.f_GetMessage(339, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
     End Sub
-    Private Sub p_txtLabel_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtMarkerName.TextChanged
+    Private Sub p_MarkerName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtMarkerName.TextChanged
         ' A name made only of spaces counts as empty, matching the trim done in MarkerName.
         btnImport.Enabled = txtMarkerName.Text.Trim().Length > 0
     End Sub
