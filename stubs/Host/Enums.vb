@@ -1,6 +1,6 @@
 ' Stand-in for the host application's object model, not the real host: the host enums that the
-' add-in uses. Each value has one name; values the add-in only makes with CType(n, ...) are fixed
-' by the add-in's code.
+' add-in uses. Each value has one name; the numbers are those that the add-in's settings and
+' stored data hold.
 
 Namespace Mindjet.MindManager.Interop
 
