@@ -3009,8 +3009,7 @@ Friend Module AutoMarkers
                                          v_ConditionFields(i_Count).s_StringValue, _
                                          v_ConditionFields(i_Count).e_Keyword.ToString, _
                                          v_ConditionFields(i_Count).b_IsQuoted.ToString, _
-                                         v_ConditionFields(i_Count).b_ContainsSpaces.ToString, _
-                                         "%6%", "%7%", "%8%", "%9%")
+                                         v_ConditionFields(i_Count).b_ContainsSpaces.ToString)
         Next
 
         Return s_Result

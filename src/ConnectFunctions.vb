@@ -76,7 +76,7 @@ Friend Module ConnectFunctions
       p_Trace(clsTracePane.enumTraceLevel.trl_Normal, s_LoadReport, False)
       '           Any version information which doesn't show correctly in the products list
       '           or relates directly to the code we are running is also reported here
-      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, f_GetMessage(1, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, f_GetMessage(1), False)
       p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "Diagnostic log file: " & s_LogFile, False)
       p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "Windows version: " & f_GetWinVersion(), False)
       p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "Windows language: " & f_GetWindowsLanguageName(), False)
@@ -148,7 +148,7 @@ Friend Module ConnectFunctions
       ' -----------------------------------------------------------
       o_Maps.Load()
       ' For example, three open maps give "3 existing maps loaded".
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, f_Format("%1% existing maps loaded", o_Maps.Count.ToString(), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, f_Format("%1% existing maps loaded", o_Maps.Count.ToString()), False)
 
     Catch ex As Exception
 

@@ -819,7 +819,7 @@ Module Events
                                 m_Topic = Nothing
                         End Select
                         If f_WatchFlag(clsTracePane.enumWatchFlags.twf_Events) Then
-                            p_Trace(clsTracePane.enumTraceLevel.trl_Events, f_Format(NameOf(m_EventObjectDeleted_Fire) & "() for %1%", m_DocumentObject.Type.ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+                            p_Trace(clsTracePane.enumTraceLevel.trl_Events, f_Format(NameOf(m_EventObjectDeleted_Fire) & "() for %1%", m_DocumentObject.Type.ToString), False)
                         End If
                         m_DocumentObject = Nothing
                     End If

@@ -829,7 +829,7 @@ Friend Module Utilities
         'Save an image as a file in the users temp directory and return file name
         Dim s_File As String = ""
         Try
-            s_File = f_Format("%1%PowerMarkers-Image-%2%.gif", Path.GetTempPath, s_Name, "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            s_File = f_Format("%1%PowerMarkers-Image-%2%.gif", Path.GetTempPath, s_Name)
             ' An existing file of the same name is reused rather than overwritten, so the name
             ' must change when the image does. Failure shows an error box and returns "".
             If Not File.Exists(s_File) Then
@@ -888,8 +888,7 @@ Friend Module Utilities
         s_Message = f_Format("%1%%n%Message: %2%%n%Source: %3%%n%Stack: %4%", s_Caption, _
                              o_Ex.Message, _
                              o_Ex.Source, _
-                             o_Ex.StackTrace, _
-                             "%5%", "%6%", "%7%", "%8%", "%9%")
+                             o_Ex.StackTrace)
         ' Inner exceptions are appended recursively, stopping at the first one with an empty
         ' message.
         If Not o_Ex.InnerException Is Nothing AndAlso o_Ex.InnerException.Message.Length > 0 Then
@@ -1687,7 +1686,7 @@ Friend Module Utilities
                 s_Tip = s_Tip.Substring(0, i_Index)
             End If
         End If
-        Return f_Wrap(f_Format(s_Tip, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), 60) 'Use the word-wrap function to give the tooltip regular margins
+        Return f_Wrap(f_Format(s_Tip), 60) 'Use the word-wrap function to give the tooltip regular margins
     End Function 'f_TooltipText
 
 #End Region

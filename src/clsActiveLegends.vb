@@ -79,8 +79,8 @@ Public Class clsActiveLegends
 
     Private Sub p_AddPopupButton(ByRef m_Command As Command, ByVal i_MsgCaption As Integer, ByVal i_MsgTip As Integer, _
                                  ByRef m_Button As Mindjet.MindManager.Interop.Control)
-        Dim s_Caption As String = f_GetMessage(i_MsgCaption, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-        Dim s_Tip As String = f_GetMessage(i_MsgTip, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+        Dim s_Caption As String = f_GetMessage(i_MsgCaption)
+        Dim s_Tip As String = f_GetMessage(i_MsgTip)
 
         ' Same command naming and caption handling as the ribbon buttons
         Ribbon.p_AddCommand(m_Command, s_Caption, s_Tip, "")
@@ -282,7 +282,7 @@ Public Class clsActiveLegends
                     Case enumGroupRemovalPermission.grp_Never
                         b_Remove = False
                     Case Else
-                        b_Remove = (f_MessageBox(f_GetMessage(N_MsgRemovePrompt, s_Name, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), _
+                        b_Remove = (f_MessageBox(f_GetMessage(N_MsgRemovePrompt, s_Name), _
                                                  MsgBoxStyle.YesNo Or MsgBoxStyle.Question) = MsgBoxResult.Yes)
                 End Select
                 If b_Remove Then p_DetachLegend(m_Topic, b_SuspendEvents)
@@ -319,7 +319,7 @@ Public Class clsActiveLegends
             e_Type = f_LegendType(m_Legend)
             m_Group = f_FindGroup(m_Legend.Document, e_Type, f_GetAttribute(m_Legend, T_GroupLegendNameAttr))
             If m_Group Is Nothing Then
-                f_MessageBox(f_GetMessage(N_MsgGroupMissing, f_GetAttribute(m_Legend, T_GroupLegendNameAttr), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), _
+                f_MessageBox(f_GetMessage(N_MsgGroupMissing, f_GetAttribute(m_Legend, T_GroupLegendNameAttr)), _
                              MsgBoxStyle.Exclamation)
                 Return False
             End If
@@ -338,7 +338,7 @@ Public Class clsActiveLegends
             b_WasReadOnly = m_Group.ReadOnly
             If b_WasReadOnly Then m_Group.ReadOnly = False
             If m_Group.MutuallyExclusive <> b_IsMutex Then m_Group.MutuallyExclusive = b_IsMutex
-            m_Group.Name = Commons.f_Format(T_GroupNameTemplate, s_Name, f_BehaviourToSuffix(e_Behaviour), "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            m_Group.Name = Commons.f_Format(T_GroupNameTemplate, s_Name, f_BehaviourToSuffix(e_Behaviour))
             If b_WasReadOnly Then m_Group.ReadOnly = True
 
             ' The map now has its own configuration, as after OK in the configuration dialogue

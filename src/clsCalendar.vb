@@ -87,7 +87,7 @@ Friend ReadOnly Property FYearHighestIndex() As Integer
             Dim s_Array() As String
             Dim i_Index As Integer
 
-            s_YearNames = Utilities.f_GetMessage(383, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            s_YearNames = Utilities.f_GetMessage(383)
             s_Array = s_YearNames.Split("|"c)
             ' The arrays are cleared before ReDim Preserve grows them one slot per entry, so a
             ' rebuild never keeps old entries.
@@ -711,61 +711,61 @@ Friend Function Dump(ByVal s_Caption As String) As String
 
         s_Result = Commons.f_Format("clsCalendar() %1%", s_Caption)
         s_Result = s_Result & _
-            Commons.f_Format("%n%MonthsInQuarter = %1%", N_MonthsInQuarter.ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%MonthsInQuarter = %1%", N_MonthsInQuarter.ToString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%Yesterday = %1%", Yesterday().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%Yesterday = %1%", Yesterday().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%Today = %1%", Today().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%Today = %1%", Today().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%Tomorrow = %1%", Tomorrow().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%Tomorrow = %1%", Tomorrow().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%WeekL1Start = %1%", WeekL1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%WeekL1Start = %1%", WeekL1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%WeekStart = %1%", WeekStart().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%WeekStart = %1%", WeekStart().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%WeekN1Start = %1%", WeekN1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%WeekN1Start = %1%", WeekN1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%WeekN2Start = %1%", WeekN2Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%WeekN2Start = %1%", WeekN2Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%MonthL1Start = %1%", MonthL1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%MonthL1Start = %1%", MonthL1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%MonthStart = %1%", MonthStart().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%MonthStart = %1%", MonthStart().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%MonthN1Start = %1%", MonthN1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%MonthN1Start = %1%", MonthN1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%MonthN2Start = %1%", MonthN2Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%MonthN2Start = %1%", MonthN2Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%QuarterL1Start = %1%", QuarterL1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%QuarterL1Start = %1%", QuarterL1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%QuarterStart = %1%", QuarterStart().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%QuarterStart = %1%", QuarterStart().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%QuarterN1Start = %1%", QuarterN1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%QuarterN1Start = %1%", QuarterN1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%QuarterN2Start = %1%", QuarterN2Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%QuarterN2Start = %1%", QuarterN2Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%FQuarterL1Start = %1%", FQuarterL1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%FQuarterL1Start = %1%", FQuarterL1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%FQuarterStart = %1%", FQuarterStart().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%FQuarterStart = %1%", FQuarterStart().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%FQuarterN1Start = %1%", FQuarterN1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%FQuarterN1Start = %1%", FQuarterN1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%FQuarterN2Start = %1%", FQuarterN2Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%FQuarterN2Start = %1%", FQuarterN2Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%YearL1Start = %1%", YearL1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%YearL1Start = %1%", YearL1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%YearStart = %1%", YearStart().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%YearStart = %1%", YearStart().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%YearN1Start = %1%", YearN1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%YearN1Start = %1%", YearN1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%YearN2Start = %1%", YearN2Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%YearN2Start = %1%", YearN2Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%FYearL1Start = %1%", FYearL1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%FYearL1Start = %1%", FYearL1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%FYearStart = %1%", FYearStart().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%FYearStart = %1%", FYearStart().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%FYearN1Start = %1%", FYearN1Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%FYearN1Start = %1%", FYearN1Start().ToShortDateString)
         s_Result = s_Result & _
-            Commons.f_Format("%n%FYearN2Start = %1%", FYearN2Start().ToShortDateString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format("%n%FYearN2Start = %1%", FYearN2Start().ToShortDateString)
 
         Dump = s_Result
 End Function

@@ -167,11 +167,11 @@ Friend Class clsDefconBehaviours
         Dim i_Entry As Integer
         Dim s_Result As String
 
-        s_Result = f_Format("%1%clsDefconBehaviours() Count = %2%", s_Prefix, i__Count.ToString, "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+        s_Result = f_Format("%1%clsDefconBehaviours() Count = %2%", s_Prefix, i__Count.ToString)
         If b_Extended Then
             For i_Entry = 0 To i__Count - 1
                 With o__Entries(i_Entry)
-                    s_Result &= f_Format("%n%%1%  %2% %3% = %4%", s_Prefix, .e__Type.ToString, f_Quote(.s__Name, ""), .e__Behaviour.ToString, "%5%", "%6%", "%7%", "%8%", "%9%")
+                    s_Result &= f_Format("%n%%1%  %2% %3% = %4%", s_Prefix, .e__Type.ToString, f_Quote(.s__Name, ""), .e__Behaviour.ToString)
                 End With
             Next
         End If

@@ -379,7 +379,7 @@ Public Class clsImportMarkers
             Case Else
                 i_Message = 88
         End Select
-        Return f_GetMessage(i_Message, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+        Return f_GetMessage(i_Message)
     End Function
 #End Region
 

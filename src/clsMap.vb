@@ -852,8 +852,7 @@ Friend Class clsMap
 
           s_Message = f_GetMessage(72, Me.o__ManagedMarkerSet(i_GroupIndex).TypeAsString, _
                                                 Me.o__ManagedMarkerSet(i_GroupIndex).Name, _
-                                                f_BehaviourToString(e_Behaviour), _
-                                                "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                                                f_BehaviourToString(e_Behaviour))
 
           p_Trace(clsTracePane.enumTraceLevel.trl_Normal, s_Message, False)
           Exit For
@@ -1088,7 +1087,7 @@ Friend Class clsMap
             ' returns a value of Finished or Aborted.
             e_Response = Me.o__ManagedMarkerSet.UpdateMarkers(clsMapMarkerSet.enumStepwiseControl.swc_Continue, False, Nothing)
             If f_WatchFlag(clsTracePane.enumWatchFlags.twf_MapUpdates) Then
-              p_Trace(clsTracePane.enumTraceLevel.trl_Debug, f_Format("clsMap{%1%}.RunUpdate() Progress=%2%", Me.m__Document.Name, e_Response.ToString, "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+              p_Trace(clsTracePane.enumTraceLevel.trl_Debug, f_Format("clsMap{%1%}.RunUpdate() Progress=%2%", Me.m__Document.Name, e_Response.ToString), False)
             End If
 
             Select Case e_Response
@@ -2188,7 +2187,7 @@ Friend Class clsMap
     s_TopicAName = Me.o__HotList.Item(i_HotListIndex).Text
     ' Topics with empty text get a substitute label, so they still sort and display.
     If s_TopicAName.Length = 0 Then
-      s_TopicAName = f_GetMessage(297, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+      s_TopicAName = f_GetMessage(297)
     End If
 
 
@@ -2272,16 +2271,16 @@ Friend Class clsMap
     If s_NodeType = T_GroupNodeTag Then
       ' The tooltip includes the child count, so it is refreshed whenever children are added or
       ' removed.
-      s_ToolTip = f_GetMessage(291, f_Wrap(o_Node.Text, 40), o_Node.Nodes.Count.ToString, "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+      s_ToolTip = f_GetMessage(291, f_Wrap(o_Node.Text, 40), o_Node.Nodes.Count.ToString)
     ElseIf s_NodeType = T_MarkerNodeTag Then
       If Me.b__TreeViewEditing Then
-        s_ToolTip = f_GetMessage(294, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+        s_ToolTip = f_GetMessage(294)
       Else
         ' In editing mode, marker nodes show the toggle hint instead of the count.
-        s_ToolTip = f_GetMessage(292, f_Wrap(o_Node.Parent.Text, 40), f_Indent(f_Wrap(o_Node.Text, 40)), f_Indent(o_Node.Nodes.Count.ToString), "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+        s_ToolTip = f_GetMessage(292, f_Wrap(o_Node.Parent.Text, 40), f_Indent(f_Wrap(o_Node.Text, 40)), f_Indent(o_Node.Nodes.Count.ToString))
       End If
     ElseIf s_NodeType = T_TopicNodeTag Then
-      s_ToolTip = f_GetMessage(293, f_Wrap(o_Node.Parent.Text, 40), f_Indent(f_Wrap(o_Node.Text, 40)), "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+      s_ToolTip = f_GetMessage(293, f_Wrap(o_Node.Parent.Text, 40), f_Indent(f_Wrap(o_Node.Text, 40)))
     End If
     ' If we don't do this, the tooltip remains open above the treeview
     '  even if the hotlistpane loses focus.
@@ -2369,7 +2368,7 @@ Friend Class clsMap
 
     ' This produces "g,m,h," with an empty field for each omitted (-9999) index. Group 2, marker
     ' 5, hot-list item 17 gives "2,5,17,", and group 2 alone gives "2,,,".
-    s_Key = f_Format("%2%%1%%3%%1%%4%%1%", ",", IIf(i_GroupIndex = N_NoIndex, "", i_GroupIndex.ToString), IIf(i_MarkerIndex = N_NoIndex, "", i_MarkerIndex.ToString), IIf(i_HotListIndex = N_NoIndex, "", i_HotListIndex.ToString), "%5%", "%6%", "%7%", "%8%", "%9%")
+    s_Key = f_Format("%2%%1%%3%%1%%4%%1%", ",", IIf(i_GroupIndex = N_NoIndex, "", i_GroupIndex.ToString), IIf(i_MarkerIndex = N_NoIndex, "", i_MarkerIndex.ToString), IIf(i_HotListIndex = N_NoIndex, "", i_HotListIndex.ToString))
     If Not i_GroupIndex = N_NoIndex Then
 
       If i_GroupIndex >= 0 And i_GroupIndex < Me.o__ManagedMarkerSet.Count Then
@@ -2486,7 +2485,7 @@ Friend Class clsMap
           ' Topic nodes whose text starts with "#" are left out of the export.
           If Not o_NodeC.Text.StartsWith("#") Then
             i_LevelCCounter += 1
-            s_Temp = f_Format("%1%%1%%2%%n%", s_Indent, o_NodeC.Text, i_LevelACounter.ToString, i_LevelBCounter.ToString, i_LevelCCounter.ToString, "%6%", "%7%", "%8%", "%9%")
+            s_Temp = f_Format("%1%%1%%2%%n%", s_Indent, o_NodeC.Text, i_LevelACounter.ToString, i_LevelBCounter.ToString, i_LevelCCounter.ToString)
           End If
 
 
@@ -2503,12 +2502,12 @@ Friend Class clsMap
               If s_SectionA.Length = 0 Then
 
                 i_LevelACounter += 1
-                s_SectionA = f_Format("%2%%n%", s_Indent, o_NodeA.Text, i_LevelACounter.ToString, "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                s_SectionA = f_Format("%2%%n%", s_Indent, o_NodeA.Text, i_LevelACounter.ToString)
                 s_TreeView &= s_SectionA
 
               End If
               i_LevelBCounter += 1
-              s_SectionB = f_Format("%1%%2%%n%", s_Indent, o_NodeB.Text, i_LevelACounter.ToString, i_LevelBCounter.ToString, "%5%", "%6%", "%7%", "%8%", "%9%")
+              s_SectionB = f_Format("%1%%2%%n%", s_Indent, o_NodeB.Text, i_LevelACounter.ToString, i_LevelBCounter.ToString)
               s_TreeView &= s_SectionB
 
             End If
@@ -2539,7 +2538,7 @@ Friend Class clsMap
 
     Const S_Template As String = "%1% Map <%2%> ActiveMode=%3% AutoMode=%4%"
 
-    Return f_Format(S_Template, s_Prefix, Me.m__Document.Name, Me.b__ActiveMode.ToString, Me.b__AutoMode.ToString, "%5%", "%6%", "%7%", "%8%", "%9%")
+    Return f_Format(S_Template, s_Prefix, Me.m__Document.Name, Me.b__ActiveMode.ToString, Me.b__AutoMode.ToString)
 
   End Function
 

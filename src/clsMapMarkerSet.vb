@@ -454,7 +454,7 @@ Friend Class clsMapMarkerSet
 
         ' Get the first topic
         If Not f_GetPrimarySelection(m_CentralTopic, m_Document) Then _
-                                m_CentralTopic = m_Document.CentralTopic.AddSubTopic(f_GetMessage(470, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+                                m_CentralTopic = m_Document.CentralTopic.AddSubTopic(f_GetMessage(470))
 
         ' Iterate by group order
         For Each e_Type In e_GroupTypeOrder
@@ -470,7 +470,7 @@ Friend Class clsMapMarkerSet
                         ' Add child markers
                         For i_Marker = 0 To o__Groups(i_Group).Count - 1
                             ' Catchall markers get no legend entry.
-                            If Not o__Groups(i_Group)(i_Marker).IsCatchall And Not o__Groups(i_Group)(i_Marker).FullName = f_GetMessage(80, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%") Then
+                            If Not o__Groups(i_Group)(i_Marker).IsCatchall And Not o__Groups(i_Group)(i_Marker).FullName = f_GetMessage(80) Then
                                 ' Marker is not a catchall
                                 o_TopicWrapper = New clsTopicWrapper(m_GroupLegendTopic.AddSubTopic(o__Groups(i_Group)(i_Marker).Name), o__Map.HideCompletedTasks)
                                 o__Groups(i_Group)(i_Marker).SetMarker(o_TopicWrapper, True)
@@ -1522,8 +1522,7 @@ Friend Class clsMapMarkerSet
                                 b_Bad = True
                                 s_Result &= f_Format("%n%Duplicate marker signature %1% at G%2%/M%3% and G%4%/M%5%", _
                                                      f_Quote(o__Groups(i_Group1).Marker(i_Marker1).Signature(True), ""), _
-                                                     i_Group1.ToString(), i_Marker1.ToString(), i_Group2.ToString(), i_Marker2.ToString(), _
-                                                     "%6%", "%7%", "%8%", "%9%")
+                                                     i_Group1.ToString(), i_Marker1.ToString(), i_Group2.ToString(), i_Marker2.ToString())
                             End If
                         End If
                     Next i_Marker2
@@ -1546,18 +1545,18 @@ Friend Class clsMapMarkerSet
 
         s_Result = ""
         If b_Extended Then
-            s_Result &= f_Format("%n%HasConfiguration: %1%", Me.HasConfiguration.ToString(), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            s_Result &= f_Format("%n%HasDefaultConfig: %1%", Me.HasDefaultConfig.ToString(), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            s_Result &= f_Format("%n%HasCustomConfig: %1%", Me.HasCustomConfig.ToString(), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            s_Result &= f_Format("%n%IsEdited: %1%", Me.IsEdited.ToString(), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            s_Result &= f_Format("%n%RollupCT: %1%", Me.RollupCT(False).ToString(), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            s_Result &= f_Format("%n%IncludeFiltered: %1%", Me.IncludeFiltered(False).ToString(), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            s_Result &= f_Format("%n%IncludeOrphans: %1%", Me.IncludeOrphans(False).ToString(), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            s_Result &= f_Format("%n%HasConfiguration: %1%", Me.HasConfiguration.ToString())
+            s_Result &= f_Format("%n%HasDefaultConfig: %1%", Me.HasDefaultConfig.ToString())
+            s_Result &= f_Format("%n%HasCustomConfig: %1%", Me.HasCustomConfig.ToString())
+            s_Result &= f_Format("%n%IsEdited: %1%", Me.IsEdited.ToString())
+            s_Result &= f_Format("%n%RollupCT: %1%", Me.RollupCT(False).ToString())
+            s_Result &= f_Format("%n%IncludeFiltered: %1%", Me.IncludeFiltered(False).ToString())
+            s_Result &= f_Format("%n%IncludeOrphans: %1%", Me.IncludeOrphans(False).ToString())
             For i_Group = 0 To i__Groups - 1
-                s_Result &= f_Format("%n%%n%%1%", o__Groups(i_Group).Dump(s_Prefix & "G" & i_Group.ToString(), b_Extended), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                s_Result &= f_Format("%n%%n%%1%", o__Groups(i_Group).Dump(s_Prefix & "G" & i_Group.ToString(), b_Extended))
             Next i_Group
         End If
-        Dump = f_Format(s_Output, s_Prefix, f_Quote(o__Map.Document.Name, ""), f_Quote(i__Groups.ToString(), ""), s_Result, "%5%", "%6%", "%7%", "%8%", "%9%")
+        Dump = f_Format(s_Output, s_Prefix, f_Quote(o__Map.Document.Name, ""), f_Quote(i__Groups.ToString(), ""), s_Result)
     End Function
 
     ''' <summary>

@@ -378,7 +378,7 @@ Friend Class clsMaps
 
             For I = 0 To (i__Size - 1)
                 If Not o__Maps(I) Is Nothing Then
-                    s_Map &= f_Format(s_Template_Map, o__Maps(I).Dump(s_Prefix, b_Extended), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                    s_Map &= f_Format(s_Template_Map, o__Maps(I).Dump(s_Prefix, b_Extended))
                 End If
             Next
 
@@ -386,7 +386,7 @@ Friend Class clsMaps
             s_Map = ""
         End If
 
-        Return f_Format(s_Template, s_Prefix, i__Count.ToString, s_Map, "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+        Return f_Format(s_Template, s_Prefix, i__Count.ToString, s_Map)
 
     End Function
 End Class

@@ -107,7 +107,7 @@ Friend Class clsMarkerGroup
             ' Colour markers created automatically in GetPhysicalMarkers are given this same
             ' message text as their name, so they are excluded from the managed count along with
             ' catch-all markers. An unmanaged group always counts 0.
-            Dim s_Catchall As String = f_GetMessage(80, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Dim s_Catchall As String = f_GetMessage(80)
             If Not e__Behaviour = enumManagedBehaviour.mgb_Unmanaged Then
                 For i_Index = 0 To i__Count - 1
                     With o__Markers(i_Index)
@@ -181,21 +181,21 @@ Friend Class clsMarkerGroup
             If s__TypeAsString.Length = 0 Then
                 Select Case e__Type
                     Case mmg.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority
-                        s__TypeAsString = f_GetMessage(81, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                        s__TypeAsString = f_GetMessage(81)
                     Case mmg.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage
-                        s__TypeAsString = f_GetMessage(83, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                        s__TypeAsString = f_GetMessage(83)
                     Case mmg.MmMapMarkerGroupType.mmMapMarkerGroupTypeTag, mmg.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextMarker
-                        s__TypeAsString = f_GetMessage(85, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                        s__TypeAsString = f_GetMessage(85)
                     Case mmg.MmMapMarkerGroupType.mmMapMarkerGroupTypeResource
-                        s__TypeAsString = f_GetMessage(86, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                        s__TypeAsString = f_GetMessage(86)
                     Case mmg.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel
-                        s__TypeAsString = f_GetMessage(87, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                        s__TypeAsString = f_GetMessage(87)
                     Case mmg.MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon, mmg.MmMapMarkerGroupType.mmMapMarkerGroupTypeSingleIcon
-                        s__TypeAsString = f_GetMessage(88, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                        s__TypeAsString = f_GetMessage(88)
                     Case mmg.MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor
-                        s__TypeAsString = f_GetMessage(89, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                        s__TypeAsString = f_GetMessage(89)
                     Case mmg.MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor
-                        s__TypeAsString = f_GetMessage(90, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                        s__TypeAsString = f_GetMessage(90)
                     Case Else
                         s__TypeAsString = "Unknown"
                 End Select
@@ -246,7 +246,7 @@ Friend Class clsMarkerGroup
             End Try
             If b_Result Then
                 Call p_Trace(clsTracePane.enumTraceLevel.trl_Debug, _
-                        f_Format("clsMarkerGroup(%1%).IsEdited: %2%, reason: %3%", Name, b_Result.ToString, s_Reason, "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), True)
+                        f_Format("clsMarkerGroup(%1%).IsEdited: %2%, reason: %3%", Name, b_Result.ToString, s_Reason), True)
             End If
             Return b_Result
         End Get
@@ -342,7 +342,7 @@ Friend Class clsMarkerGroup
                                 End If
                             Next
                             If i_Marker = N_NoIndex Then
-                                i_Marker = AddMarker(Nothing, f_GetMessage(80, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), o_Topic.FillColorValue).Index
+                                i_Marker = AddMarker(Nothing, f_GetMessage(80), o_Topic.FillColorValue).Index
                             End If
                             Call o_PhysicalLists(i__Index).Add(i_Marker)
                         End If
@@ -359,7 +359,7 @@ Friend Class clsMarkerGroup
                                 End If
                             Next
                             If i_Marker = N_NoIndex Then
-                                i_Marker = AddMarker(Nothing, f_GetMessage(80, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), o_Topic.TextColorValue).Index
+                                i_Marker = AddMarker(Nothing, f_GetMessage(80), o_Topic.TextColorValue).Index
                             End If
                             Call o_PhysicalLists(i__Index).Add(i_Marker)
                         End If
@@ -579,9 +579,9 @@ Friend Class clsMarkerGroup
     Private Function f_ContinuePrompt(ByVal m_Topic As mm.Topic, ByVal i_MarkerIndex As Integer) As System.Windows.Forms.DialogResult
         Dim b_Visible As Boolean = o_frmProgress.Visible
         If f_ScrollToTopic(m_Topic, True) Then
-            o_frmOverwrite.HeaderText = f_GetMessage(401, TypeAsString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            o_frmOverwrite.HeaderText = f_GetMessage(401, TypeAsString)
             o_frmOverwrite.BodyText = f_GetMessage(402, s__CleanName, TypeAsString,
-                o__Markers(i_MarkerIndex).Name, f_CleanTopicText(m_Topic.Text), "%5%", "%6%", "%7%", "%8%", "%9%")
+                o__Markers(i_MarkerIndex).Name, f_CleanTopicText(m_Topic.Text))
             ' The progress form is hidden only while the modal dialog is open, and is shown again
             ' only if it was visible before.
             If b_Visible Then o_frmProgress.Hide()
@@ -621,13 +621,12 @@ Friend Class clsMarkerGroup
         Dim s_Markers As String = ""
         If b_Extended Then
             For i_Index = 0 To i__Count - 1
-                s_Markers += f_Format("%n%%1%", o__Markers(i_Index).Dump(s_Prefix + "/M" + i_Index.ToString, b_Extended), _
-                        "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                s_Markers += f_Format("%n%%1%", o__Markers(i_Index).Dump(s_Prefix + "/M" + i_Index.ToString, b_Extended))
             Next
         End If
         Return s_Prefix + f_Format(s_Template, _
             f_Quote(e__Type.ToString, "mmMapMarkerGroupType"), s__CleanName, b__IsMutex.ToString, e__Behaviour.ToString, _
-            s__Signature, s__ImageKey, i__Count.ToString, s_Markers, "%9%")
+            s__Signature, s__ImageKey, i__Count.ToString, s_Markers)
     End Function
 #End Region
 

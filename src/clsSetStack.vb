@@ -132,12 +132,12 @@ Friend Class clsSetStack
         If b_Extended Then
             ' Listed from the top level down to index 0.
             For i_Ptr = i__Top To 0 Step -1
-                s_Formatted += Commons.f_Format(s_Format2, s_Prefix, i_Ptr.ToString, o__Items(i_Ptr).Dump(s_Prefix, b_Extended), "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                s_Formatted += Commons.f_Format(s_Format2, s_Prefix, i_Ptr.ToString, o__Items(i_Ptr).Dump(s_Prefix, b_Extended))
             Next i_Ptr
         End If
 
         '---  Done
-        Return Commons.f_Format(s_Format1, s_Prefix, i__Size.ToString, i__Top.ToString, s_Formatted, "%5%", "%6%", "%7%", "%8%", "%9%")
+        Return Commons.f_Format(s_Format1, s_Prefix, i__Size.ToString, i__Top.ToString, s_Formatted)
 
     End Function
 
@@ -278,7 +278,7 @@ Friend Class clsSetData
 
         '---  Done
         Return s_Prefix & _
-            Commons.f_Format(s_Format, s_Attr1, i__Counter1.ToString, i__Counter2.ToString, s_Attr2, s_Attr3, "%6%", "%7%", "%8%", "%9%")
+            Commons.f_Format(s_Format, s_Attr1, i__Counter1.ToString, i__Counter2.ToString, s_Attr2, s_Attr3)
 
     End Function
 #End Region

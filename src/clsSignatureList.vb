@@ -351,7 +351,7 @@ Friend Class clsSignatureList
         s_Lead = ""
         If b_Extended And i__Count > 0 Then
             For i_Ptr = 0 To i__Count - 1
-                s_Lead += Commons.f_Format(s_Format2, s_Prefix, i_Ptr.ToString, o__Signatures(i_Ptr).Text, o__Signatures(i_Ptr).Abandon.ToString, "%5%", "%6%", "%7%", "%8%", "%9%")
+                s_Lead += Commons.f_Format(s_Format2, s_Prefix, i_Ptr.ToString, o__Signatures(i_Ptr).Text, o__Signatures(i_Ptr).Abandon.ToString)
             Next i_Ptr
         Else
             ' Without extended output, shows the stored attribute string as last read or written.
@@ -359,7 +359,7 @@ Friend Class clsSignatureList
         End If
 
         '---  Done
-        Return Commons.f_Format(s_Format1, s_Prefix, Commons.f_Quote(If(m__Topic Is Nothing, "", Utilities.f_CleanTopicText(m__Topic.Text)), ""), i__Count.ToString, s_Lead, "%5%", "%6%", "%7%", "%8%", "%9%")
+        Return Commons.f_Format(s_Format1, s_Prefix, Commons.f_Quote(If(m__Topic Is Nothing, "", Utilities.f_CleanTopicText(m__Topic.Text)), ""), i__Count.ToString, s_Lead)
 
     End Function
 #End Region

@@ -343,7 +343,7 @@ Friend Class clsTopicPool
 
         '---  Heading
         s_Line = Commons.f_Format("clsTopicPool:%1%%n%Size=%2%  Used count=%3%  Keep=%4%", _
-                                 s_Caption, i__Slots.ToString, i__Count.ToString, k__Keep.ToString, "%5%", "%6%", "%7%", "%8%", "%9%")
+                                 s_Caption, i__Slots.ToString, i__Count.ToString, k__Keep.ToString)
 
         '---  Retrieve data
         For i_Ptr = 0 To i__Slots - 1
@@ -357,10 +357,10 @@ Friend Class clsTopicPool
                     '  %4%  = Serial
                     '  %5% - %9% Filler
                     s_Line += Commons.f_Format("%n%[%1%] PrimaryObjectType=<%2%> Retrievals=<%3%> Serial=%4%", _
-                                    i_Ptr.ToString, .m_PrimaryObject.Type.ToString, .i_Retrievals.ToString, .k_Serial.ToString, "%5%", "%6%", "%7%", "%8%", "%9%")
+                                    i_Ptr.ToString, .m_PrimaryObject.Type.ToString, .i_Retrievals.ToString, .k_Serial.ToString)
 
-                    If .m_SecondaryTopicA IsNot Nothing Then s_Line += Commons.f_Format(" SecondaryTopicA defined", "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-                    If .m_SecondaryTopicB IsNot Nothing Then s_Line += Commons.f_Format(" SecondaryTopicB defined", "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                    If .m_SecondaryTopicA IsNot Nothing Then s_Line += Commons.f_Format(" SecondaryTopicA defined")
+                    If .m_SecondaryTopicB IsNot Nothing Then s_Line += Commons.f_Format(" SecondaryTopicB defined")
 
                 End If
             End With

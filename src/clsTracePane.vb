@@ -101,9 +101,9 @@ Friend Class clsTracePane
           'first time activation
           If f_CreateTraceForm() Then
             If Not f_CreateTracePane(CInt(o__TracePage.Handle), _
-                                     Ribbon.f_GetImagePath(Utilities.f_GetMessage(268, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")), _
-                                     Utilities.f_GetMessage(250, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), _
-                                     Utilities.f_GetMessage(250, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")) Then
+                                     Ribbon.f_GetImagePath(Utilities.f_GetMessage(268)), _
+                                     Utilities.f_GetMessage(250), _
+                                     Utilities.f_GetMessage(250)) Then
               Value = False
             End If
           End If
@@ -116,7 +116,7 @@ Friend Class clsTracePane
           End If
           ' Calls f_AddLine directly so the message bypasses the level filter and the activation
           ' check.
-          f_AddLine(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(266, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+          f_AddLine(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(266), False)
         End If
         ' False when the pane could not be made, so the next activation tries again.
         b__Activated = Value
@@ -125,7 +125,7 @@ Friend Class clsTracePane
 
         b__Activated = False
         If m__TracePane IsNot Nothing Then
-          f_AddLine(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(267, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+          f_AddLine(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(267), False)
           ' The pane is handed back with the state saved at creation. Afterwards the first
           ' remaining pane is activated, using the collection's 1-based index.
           TaskPane.f_DestroyTaskPane(m__TracePane, b__TracePaneExisted, i__TracePaneSavedHWnd)
@@ -155,7 +155,7 @@ Friend Class clsTracePane
       If e__TraceLevel <> Value Then
         ' The change is logged before the new level is stored, and it bypasses the level filter.
         f_AddLine(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(263, _
-          Commons.f_CleanEnumName(Value.ToString, False), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+          Commons.f_CleanEnumName(Value.ToString, False)), False)
         e__TraceLevel = Value
         If o__TracePage IsNot Nothing Then
           o__TracePage.TxtCommand.Enabled = (e__TraceLevel >= enumTraceLevel.trl_Debug)
@@ -258,10 +258,10 @@ Friend Class clsTracePane
     Try
       f_RenderMsg = Utilities.f_GetMessage(269, s_Stamp, _
                                            Commons.f_CleanEnumName(e_Level.ToString, False), _
-                                           s_Msg, "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                                           s_Msg)
       ' Shows the total number of occurrences, i_Repeat + 1. For example, i_Repeat = 2 is shown as
       ' 3.
-      If i_Repeat > 0 Then f_RenderMsg = f_RenderMsg & Utilities.f_GetMessage(270, CStr(i_Repeat + 1), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+      If i_Repeat > 0 Then f_RenderMsg = f_RenderMsg & Utilities.f_GetMessage(270, CStr(i_Repeat + 1))
     Catch ex As Exception
       Utilities.f_MessageBox(ex.Message, MsgBoxStyle.Exclamation)
     End Try
@@ -274,7 +274,7 @@ Friend Class clsTracePane
     ' If no text is given, the user is asked. A cancelled input box ends here, and an empty answer
     ' traces nothing.
     If s_Text.Length = 0 Then If Not Utilities.f_InputBox("Marker text", s_Text) Then Exit Sub
-    If s_Text.Length > 0 Then Utilities.p_Trace(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(262, s_Text.Trim, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+    If s_Text.Length > 0 Then Utilities.p_Trace(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(262, s_Text.Trim), False)
   End Sub
 
   Friend Property WatchFlag(ByVal e_Flag As enumWatchFlags) As Boolean
@@ -313,7 +313,7 @@ Friend Class clsTracePane
     ' the new pending line.
     p_MergeLastMsg()
     sb__TraceText.Length = 0
-    f_AddLine(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(265, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+    f_AddLine(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(265), False)
   End Sub
 
   Friend Sub Copy(ByVal b_Silent As Boolean)
@@ -321,7 +321,7 @@ Friend Class clsTracePane
     ' following identical message then starts a new line instead of folding into it.
     p_MergeLastMsg()
     Clipboard.SetData(DataFormats.Text, sb__TraceText.ToString)
-    If Not b_Silent Then Utilities.f_MessageBox(Utilities.f_GetMessage(264, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), MsgBoxStyle.Information)
+    If Not b_Silent Then Utilities.f_MessageBox(Utilities.f_GetMessage(264), MsgBoxStyle.Information)
   End Sub
 
   Friend Sub Report(ByVal e_TraceLevel As enumTraceLevel, _
@@ -403,7 +403,7 @@ Friend Class clsTracePane
         If o_Maps.HasValidMap Then
           ' Outside ActiveMode, the marker set is loaded before it is dumped.
           If Not o_Maps.ActiveMode Then o_Maps.ActiveMap.ManagedMarkerSet.LoadSettingsAndMarkers(True, True)
-          Utilities.p_Trace(e_TraceLevel, Commons.f_Format("%n%%1%%n%%2%%n%%1%", "------------------------", o_Maps.ActiveMap.ManagedMarkerSet.Dump("", True), "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+          Utilities.p_Trace(e_TraceLevel, Commons.f_Format("%n%%1%%n%%2%%n%%1%", "------------------------", o_Maps.ActiveMap.ManagedMarkerSet.Dump("", True)), False)
           Utilities.p_Trace(e_TraceLevel, o_Maps.ActiveMap.ManagedMarkerSet.Check, False)
         Else
           Utilities.p_Trace(e_TraceLevel, "No document open", False)
@@ -448,7 +448,7 @@ Friend Class clsTracePane
                           If .Count > 0 Then
                               Utilities.p_Trace(e_TraceLevel, .Dump("", (e_Report = enumTraceReports.trr_ReportSelectedTopicsExtended)), False)
                           Else
-                              Utilities.p_Trace(e_TraceLevel, Commons.f_Format("Topic %1% is not signed", Commons.f_Quote(Utilities.f_CleanTopicText(o_Topic.Text), ""), "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), False)
+                              Utilities.p_Trace(e_TraceLevel, Commons.f_Format("Topic %1% is not signed", Commons.f_Quote(Utilities.f_CleanTopicText(o_Topic.Text), "")), False)
                           End If
                       End With
                   End If

@@ -50,8 +50,7 @@ Friend Class frmConfig
     Private Sub p_Import_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnImport.Click
         Dim s_Message As String = ""
 
-        If Utilities.f_MessageBox(Commons.f_Format(Utilities.f_GetMessage(226, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), _
-                        "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), _
+        If Utilities.f_MessageBox(Commons.f_Format(Utilities.f_GetMessage(226)), _
                         MsgBoxStyle.OkCancel Or MsgBoxStyle.Question) = MsgBoxResult.Ok Then
 
             Me.UseWaitCursor = True
@@ -69,17 +68,17 @@ Friend Class frmConfig
                 End If
 
                 'report number of orphans imported
-                s_Message += Utilities.f_GetMessage(337, Me.o__ImportMarkers.ImportedMarkers.ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                s_Message += Utilities.f_GetMessage(337, Me.o__ImportMarkers.ImportedMarkers.ToString)
 
             Else
-                s_Message += Utilities.f_GetMessage(338, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                s_Message += Utilities.f_GetMessage(338)
 
             End If
 
             'report number of markers in non-imported topics
             '   these are topics with legacy markers
             If Me.o__ImportMarkers.NonImportedMarkers > 0 Then
-                s_Message += Utilities.f_GetMessage(336, Me.o__ImportMarkers.NonImportedMarkers.ToString, "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                s_Message += Utilities.f_GetMessage(336, Me.o__ImportMarkers.NonImportedMarkers.ToString)
             End If
 
             Utilities.f_MessageBox(s_Message, MsgBoxStyle.Information)
@@ -165,7 +164,7 @@ Friend Class frmConfig
     End Sub
 
     Private Sub p_MyHelp()
-        Ribbon.p_HelpCommand(Utilities.f_GetMessage(217, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+        Ribbon.p_HelpCommand(Utilities.f_GetMessage(217))
     End Sub
 
     Private Sub p_Cancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
@@ -183,7 +182,7 @@ Friend Class frmConfig
     Private Function f_CancelPermission() As Boolean
         Dim b_HasPermission As Boolean = True
         If Me.IsEdited Then
-            Select Case MsgBox(Utilities.f_GetMessage(227, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"), _
+            Select Case MsgBox(Utilities.f_GetMessage(227), _
                                MsgBoxStyle.YesNoCancel, My.Resources.T_AddInDisplayName)
                 Case Is = MsgBoxResult.Yes
                     Me.p_Save()
@@ -198,50 +197,50 @@ Friend Class frmConfig
 
     Private Sub p_LoadTexts()
         With Me
-            .Text = Utilities.f_GetMessage(200, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            .Text = Utilities.f_GetMessage(200)
 
             'section headings
-            .lblTableTitle.Text = Utilities.f_GetMessage(201, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            .lblTableTitle.Text = Utilities.f_GetMessage(201)
 
             'checkboxes
-            .chkRollupCT.Text = Utilities.f_GetMessage(203, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            Utilities.p_SetToolTip(.tipRollupCT, .chkRollupCT, Utilities.f_GetMessage(204, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .chkRollupCT.Text = Utilities.f_GetMessage(203)
+            Utilities.p_SetToolTip(.tipRollupCT, .chkRollupCT, Utilities.f_GetMessage(204))
 
-            .chkIncludeFiltered.Text = Utilities.f_GetMessage(205, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            Utilities.p_SetToolTip(.tipIncludeFiltered, .chkIncludeFiltered, Utilities.f_GetMessage(206, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .chkIncludeFiltered.Text = Utilities.f_GetMessage(205)
+            Utilities.p_SetToolTip(.tipIncludeFiltered, .chkIncludeFiltered, Utilities.f_GetMessage(206))
 
             'buttons
-            .btnImport.Text = Utilities.f_GetMessage(207, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            Utilities.p_SetToolTip(.tipImport, .btnImport, Utilities.f_GetMessage(208, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .btnImport.Text = Utilities.f_GetMessage(207)
+            Utilities.p_SetToolTip(.tipImport, .btnImport, Utilities.f_GetMessage(208))
 
             'checkboxes
-            .chkIncludeOrphans.Text = Utilities.f_GetMessage(209, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            Utilities.p_SetToolTip(.tipIncludeOrphans, .chkIncludeOrphans, Utilities.f_GetMessage(210, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .chkIncludeOrphans.Text = Utilities.f_GetMessage(209)
+            Utilities.p_SetToolTip(.tipIncludeOrphans, .chkIncludeOrphans, Utilities.f_GetMessage(210))
 
-            .chkIgnoreLegends.Text = Utilities.f_GetMessage(211, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            Utilities.p_SetToolTip(.tipIgnoreLegends, .chkIgnoreLegends, Utilities.f_GetMessage(212, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .chkIgnoreLegends.Text = Utilities.f_GetMessage(211)
+            Utilities.p_SetToolTip(.tipIgnoreLegends, .chkIgnoreLegends, Utilities.f_GetMessage(212))
 
             'table headings
-            .lblGroupHeading.Text = Utilities.f_GetMessage(213, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            .lblMarkerCountHeading.Text = Utilities.f_GetMessage(214, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            .lblMutexHeading.Text = Utilities.f_GetMessage(215, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            .lblBehaviourHeading.Text = Utilities.f_GetMessage(216, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            .lblGroupHeading.Text = Utilities.f_GetMessage(213)
+            .lblMarkerCountHeading.Text = Utilities.f_GetMessage(214)
+            .lblMutexHeading.Text = Utilities.f_GetMessage(215)
+            .lblBehaviourHeading.Text = Utilities.f_GetMessage(216)
 
             'bottom bar buttons
-            .btnHelp.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(12, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            Utilities.p_SetToolTip(.tipHelp, .btnHelp, Utilities.f_GetMessage(13, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .btnHelp.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(12))
+            Utilities.p_SetToolTip(.tipHelp, .btnHelp, Utilities.f_GetMessage(13))
 
-            .btnClear.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(218, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            Utilities.p_SetToolTip(.tipClear, .btnClear, Utilities.f_GetMessage(219, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .btnClear.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(218))
+            Utilities.p_SetToolTip(.tipClear, .btnClear, Utilities.f_GetMessage(219))
 
-            .btnDefcon.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(220, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            Utilities.p_SetToolTip(.tipDefcon, .btnDefcon, Utilities.f_GetMessage(221, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .btnDefcon.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(220))
+            Utilities.p_SetToolTip(.tipDefcon, .btnDefcon, Utilities.f_GetMessage(221))
 
-            .btnOK.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(222, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            Utilities.p_SetToolTip(.tipOK, .btnOK, Utilities.f_GetMessage(223, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .btnOK.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(222))
+            Utilities.p_SetToolTip(.tipOK, .btnOK, Utilities.f_GetMessage(223))
 
-            .btnCancel.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(224, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            Utilities.p_SetToolTip(.tipCancel, .btnCancel, Utilities.f_GetMessage(225, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .btnCancel.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(224))
+            Utilities.p_SetToolTip(.tipCancel, .btnCancel, Utilities.f_GetMessage(225))
         End With
     End Sub
 
@@ -257,7 +256,7 @@ Friend Class frmConfig
             s_ConfigTelltale = T_ConfigTelltale
 
         End If
-        Me.grpSettings.Text = Utilities.f_GetMessage(202, Me.m__Document.Name, s_ConfigTelltale, "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+        Me.grpSettings.Text = Utilities.f_GetMessage(202, Me.m__Document.Name, s_ConfigTelltale)
 
         ' AddRows lets controls added past the last row append new rows.
         Me.tblMarkerSet.GrowStyle = TableLayoutPanelGrowStyle.AddRows
@@ -729,7 +728,7 @@ Friend Class frmConfig
             End If
 
             'set suffix
-            Me.m__Group.Name = Commons.f_Format("%1%%2%", Me.s__CleanName, Utilities.f_BehaviourToSuffix(Me.e__Behaviour), "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            Me.m__Group.Name = Commons.f_Format("%1%%2%", Me.s__CleanName, Utilities.f_BehaviourToSuffix(Me.e__Behaviour))
             ' The reference values are updated so IsEdited reads False after a write.
             Me.e__BehaviourRef = Me.e__Behaviour
 

@@ -10,18 +10,18 @@ Friend Class frmImportMarker
         With Me
             ' Captions and tooltips come from the message table and replace the designer
             ' placeholder text when the form loads.
-            .Text = Utilities.f_GetMessage(300, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            .lblMarkerNameCaption.Text = Utilities.f_GetMessage(301, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            .btnHelp.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(12, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            Utilities.p_SetToolTip(.tipHelp, .btnHelp, Utilities.f_GetMessage(13, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            .btnImport.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(302, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            Utilities.p_SetToolTip(.tipImport, .btnImport, Utilities.f_GetMessage(303, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            .btnSkipMarker.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(304, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            Utilities.p_SetToolTip(.tipSkipMarker, .btnSkipMarker, Utilities.f_GetMessage(305, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            .btnSkipGroup.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(306, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            Utilities.p_SetToolTip(.tipSkipGroup, .btnSkipGroup, Utilities.f_GetMessage(307, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            .btnCancel.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(308, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            Utilities.p_SetToolTip(.tipCancel, .btnCancel, Utilities.f_GetMessage(309, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .Text = Utilities.f_GetMessage(300)
+            .lblMarkerNameCaption.Text = Utilities.f_GetMessage(301)
+            .btnHelp.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(12))
+            Utilities.p_SetToolTip(.tipHelp, .btnHelp, Utilities.f_GetMessage(13))
+            .btnImport.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(302))
+            Utilities.p_SetToolTip(.tipImport, .btnImport, Utilities.f_GetMessage(303))
+            .btnSkipMarker.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(304))
+            Utilities.p_SetToolTip(.tipSkipMarker, .btnSkipMarker, Utilities.f_GetMessage(305))
+            .btnSkipGroup.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(306))
+            Utilities.p_SetToolTip(.tipSkipGroup, .btnSkipGroup, Utilities.f_GetMessage(307))
+            .btnCancel.Text = Ribbon.f_CropShortcut(Utilities.f_GetMessage(308))
+            Utilities.p_SetToolTip(.tipCancel, .btnCancel, Utilities.f_GetMessage(309))
         End With
     End Sub
     Private Sub frmImportMarker_KeyDown(ByVal o_Sender As Object, ByVal o_KeyEventArgs As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
@@ -39,7 +39,7 @@ Friend Class frmImportMarker
         p_MyHelp()
     End Sub
     Private Sub p_MyHelp()
-        Ribbon.p_HelpCommand(Utilities.f_GetMessage(339, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+        Ribbon.p_HelpCommand(Utilities.f_GetMessage(339))
     End Sub
     Private Sub p_MarkerName_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtMarkerName.TextChanged
         ' A name made only of spaces counts as empty, matching the trim done in MarkerName.
@@ -96,26 +96,26 @@ Friend Class frmImportMarker
 
         Select Case o_ImportMarker.e__GroupType
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPriority
-                lblIconCaption.Text = Utilities.f_GetMessage(310, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                lblIconCaption.Text = Utilities.f_GetMessage(310)
                 p_SetImage(Utilities.f_IndexToPriorityName(o_ImportMarker.i__Value))
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTaskPercentage
-                lblIconCaption.Text = Utilities.f_GetMessage(312, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                lblIconCaption.Text = Utilities.f_GetMessage(312)
                 p_SetImage(Utilities.f_IndexToPercentCompleteName(o_ImportMarker.i__Value))
             ' Flags and smart tags use the same label icon as stamps.
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFlag, _
                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeSmartTag
-                lblIconCaption.Text = Utilities.f_GetMessage(315, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                lblIconCaption.Text = Utilities.f_GetMessage(315)
                 p_SetImage("label_16")
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeResource
-                lblIconCaption.Text = Utilities.f_GetMessage(317, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                lblIconCaption.Text = Utilities.f_GetMessage(317)
                 p_SetImage("resource_16")
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeStamp
-                lblIconCaption.Text = Utilities.f_GetMessage(318, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                lblIconCaption.Text = Utilities.f_GetMessage(318)
                 p_SetImage("label_16")
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeOther, _
                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeUser, _
                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeIcon
-                lblIconCaption.Text = Utilities.f_GetMessage(319, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                lblIconCaption.Text = Utilities.f_GetMessage(319)
                 Dim e_IconType As Mindjet.MindManager.Interop.MmIconType = o_ImportMarker.e__IconType
                 ' Only system icons show an image here, using s__Value as the resource name.
                 If e_IconType = Mindjet.MindManager.Interop.MmIconType.mmIconTypeSystemIcon Then
@@ -124,19 +124,19 @@ Friend Class frmImportMarker
                     p_SetImage("")
                 End If
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeLineColor
-                lblIconCaption.Text = Utilities.f_GetMessage(320, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                lblIconCaption.Text = Utilities.f_GetMessage(320)
                 ' Line colour and line style markers both show the same swatch, tinted with the
                 ' marker's ARGB value.
                 p_SetSwatch("swatch_16", o_ImportMarker.i__ARGBValue)
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeLineStyle
-                lblIconCaption.Text = Utilities.f_GetMessage(321, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                lblIconCaption.Text = Utilities.f_GetMessage(321)
                 p_SetSwatch("swatch_16", o_ImportMarker.i__ARGBValue)
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFillColor, _
                 Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeFontColor
-                lblIconCaption.Text = Utilities.f_GetMessage(322, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                lblIconCaption.Text = Utilities.f_GetMessage(322)
                 p_SetSwatch("swatch_16", o_ImportMarker.i__ARGBValue)
             Case Mindjet.MindManager.Interop.MmMapMarkerGroupType.mmMapMarkerGroupTypeTextLabel
-                lblIconCaption.Text = Utilities.f_GetMessage(323, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+                lblIconCaption.Text = Utilities.f_GetMessage(323)
                 p_SetImage("label_16")
         End Select
     End Sub

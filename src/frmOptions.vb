@@ -14,13 +14,13 @@ Friend Class frmOptions
 
         With Me
 
-            .lblTitle.Text = Utilities.f_GetMessage(370, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            .chkShowSplash.Text = Utilities.f_GetMessage(371, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            .chkWarnBeforeOverwrite.Text = Utilities.f_GetMessage(372, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            .chkCompatibilityWarnings.Text = Utilities.f_GetMessage(373, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            .chkFocusWhenSelecting.Text = Utilities.f_GetMessage(374, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            .chkShowToolTips.Text = Utilities.f_GetMessage(375, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
-            .lblFYStart.Text = Utilities.f_GetMessage(382, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            .lblTitle.Text = Utilities.f_GetMessage(370)
+            .chkShowSplash.Text = Utilities.f_GetMessage(371)
+            .chkWarnBeforeOverwrite.Text = Utilities.f_GetMessage(372)
+            .chkCompatibilityWarnings.Text = Utilities.f_GetMessage(373)
+            .chkFocusWhenSelecting.Text = Utilities.f_GetMessage(374)
+            .chkShowToolTips.Text = Utilities.f_GetMessage(375)
+            .lblFYStart.Text = Utilities.f_GetMessage(382)
 
             .cboFYStart.Items.Clear()
             ' The calendar is destroyed and rebuilt before listing, so the months come from a
@@ -34,12 +34,12 @@ Friend Class frmOptions
                 .cboFYStart.Items.Add(AutoMarkers.o_Calendar(i))
             Next
 
-            .lblGroupRemovalPermission.Text = Utilities.f_GetMessage(385, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+            .lblGroupRemovalPermission.Text = Utilities.f_GetMessage(385)
             ' Items take positions 0, 1 and 2 in the order added, so any code reading
             ' SelectedIndex depends on this order.
-            .cboGroupRemovalPermission.Items.Add(Utilities.f_GetMessage(386, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            .cboGroupRemovalPermission.Items.Add(Utilities.f_GetMessage(387, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
-            .cboGroupRemovalPermission.Items.Add(Utilities.f_GetMessage(388, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%"))
+            .cboGroupRemovalPermission.Items.Add(Utilities.f_GetMessage(386))
+            .cboGroupRemovalPermission.Items.Add(Utilities.f_GetMessage(387))
+            .cboGroupRemovalPermission.Items.Add(Utilities.f_GetMessage(388))
 
         End With
 
@@ -51,7 +51,7 @@ Friend Class frmOptions
 
     Private Sub p_MyHelp()
         ' The help context ID comes from the message table, like the captions.
-        Dim s_ContextID As String = f_GetMessage(399, "%1%", "%2%", "%3%", "%4%", "%5%", "%6%", "%7%", "%8%", "%9%")
+        Dim s_ContextID As String = f_GetMessage(399)
         Ribbon.p_HelpCommand(s_ContextID)
     End Sub
 
