@@ -2815,27 +2815,27 @@ Friend Module AutoMarkers
                             ' is compared case-sensitively. An unquoted value passes True and
                             ' is compared ignoring case.
                             If v_ConditionFields(2).b_IsQuoted Then
-                                b_Result = o.Text(False, enumAutoMarkerKeyword.amk_Undefined, "").IndexOf(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCulture) >= 0
+                                b_Result = o.Text(False).IndexOf(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCulture) >= 0
                             Else
-                                b_Result = o.Text(True, enumAutoMarkerKeyword.amk_Undefined, "").IndexOf(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCultureIgnoreCase) >= 0
+                                b_Result = o.Text(True).IndexOf(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCultureIgnoreCase) >= 0
                             End If
                         End If
 
                     Case enumAutoMarkerKeyword.amk_StartsWith
                         If v_ConditionFields(2).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
                             If v_ConditionFields(2).b_IsQuoted Then
-                                b_Result = o.Text(False, enumAutoMarkerKeyword.amk_Undefined, "").StartsWith(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCulture)
+                                b_Result = o.Text(False).StartsWith(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCulture)
                             Else
-                                b_Result = o.Text(True, enumAutoMarkerKeyword.amk_Undefined, "").StartsWith(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCultureIgnoreCase)
+                                b_Result = o.Text(True).StartsWith(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCultureIgnoreCase)
                             End If
                         End If
 
                     Case enumAutoMarkerKeyword.amk_EndsWith
                         If v_ConditionFields(2).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
                             If v_ConditionFields(2).b_IsQuoted Then
-                                b_Result = o.Text(False, enumAutoMarkerKeyword.amk_Undefined, "").EndsWith(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCulture)
+                                b_Result = o.Text(False).EndsWith(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCulture)
                             Else
-                                b_Result = o.Text(True, enumAutoMarkerKeyword.amk_Undefined, "").EndsWith(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCultureIgnoreCase)
+                                b_Result = o.Text(True).EndsWith(v_ConditionFields(2).s_StringValue, StringComparison.CurrentCultureIgnoreCase)
                             End If
                         End If
 
@@ -2844,9 +2844,9 @@ Friend Module AutoMarkers
                     Case enumAutoMarkerKeyword.amk_Is
                         If v_ConditionFields(2).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
                             If v_ConditionFields(2).b_IsQuoted Then
-                                b_Result = (o.Text(False, enumAutoMarkerKeyword.amk_Undefined, "") = v_ConditionFields(2).s_StringValue)
+                                b_Result = (o.Text(False) = v_ConditionFields(2).s_StringValue)
                             Else
-                                b_Result = (o.Text(True, enumAutoMarkerKeyword.amk_Undefined, "").ToUpper = v_ConditionFields(2).s_StringValue.ToUpper)
+                                b_Result = (o.Text(True).ToUpper = v_ConditionFields(2).s_StringValue.ToUpper)
                             End If
                         End If
 
@@ -2856,9 +2856,9 @@ Friend Module AutoMarkers
                     Case Else
                         If v_ConditionFields(1).e_Keyword <> AutoMarkers.enumAutoMarkerKeyword.amk_Undefined Then
                             If v_ConditionFields(1).b_IsQuoted Then
-                                b_Result = (o.Text(False, enumAutoMarkerKeyword.amk_Undefined, "") = v_ConditionFields(1).s_StringValue)
+                                b_Result = (o.Text(False) = v_ConditionFields(1).s_StringValue)
                             Else
-                                b_Result = (o.Text(True, enumAutoMarkerKeyword.amk_Undefined, "").ToUpper = v_ConditionFields(1).s_StringValue.ToUpper)
+                                b_Result = (o.Text(True).ToUpper = v_ConditionFields(1).s_StringValue.ToUpper)
                             End If
                         End If
                 End Select

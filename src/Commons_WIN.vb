@@ -45,7 +45,7 @@ Partial Module Commons
          f_FindFile = File.Exists(s_Path & s_Shot)
          If f_FindFile Then Exit For
          Utilities.p_Trace(clsTracePane.enumTraceLevel.trl_Debug, f_Format( _
-               "Failed to find file <%2%> in <%1%>", s_Path, s_Shot), False)
+               "Failed to find file <%2%> in <%1%>", s_Path, s_Shot))
       Next
    End Function
 
@@ -87,7 +87,7 @@ Partial Module Commons
                Utilities.p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_Format(
                      "Unknown verb <%1%> in verbs <%2%>" & _
                      "when launching <%3%%4%>", _
-                     s_Verb, s_Verbs, s_Path, s_File), False)
+                     s_Verb, s_Verbs, s_Path, s_File))
             End If
          End If
 

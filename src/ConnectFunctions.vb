@@ -71,25 +71,25 @@ Friend Module ConnectFunctions
         o_Trace.Activated = True
         o_Trace.Visible = True
       End If
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnConnection() started", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnConnection() started")
       '           Report external messages which have been loaded from configuration files
-      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, s_LoadReport, False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, s_LoadReport)
       '           Any version information which doesn't show correctly in the products list
       '           or relates directly to the code we are running is also reported here
-      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, f_GetMessage(1), False)
-      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "Diagnostic log file: " & s_LogFile, False)
-      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "Windows version: " & f_GetWinVersion(), False)
-      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "Windows language: " & f_GetWindowsLanguageName(), False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, f_GetMessage(1))
+      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "Diagnostic log file: " & s_LogFile)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "Windows version: " & f_GetWinVersion())
+      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "Windows language: " & f_GetWindowsLanguageName())
       p_DotNetReport(clsTracePane.enumTraceLevel.trl_Normal)
-      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "PowerMarkers " & f_GetPMEdition() & " " & f_GetPMBuild() & " for MindManager v" & f_GetMMTargetVersion(), False)
-      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, f_GetMMEdition() & " v" & f_GetMMVersion(), False)
-      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "MindManager resource language: " & f_GetMMResourceLanguage(), False)
-      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "MindManager Object Model v" & f_GetMMOMVersion(), False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "PowerMarkers " & f_GetPMEdition() & " " & f_GetPMBuild() & " for MindManager v" & f_GetMMTargetVersion())
+      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, f_GetMMEdition() & " v" & f_GetMMVersion())
+      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "MindManager resource language: " & f_GetMMResourceLanguage())
+      p_Trace(clsTracePane.enumTraceLevel.trl_Normal, "MindManager Object Model v" & f_GetMMOMVersion())
 
       ' Per-user initialisation
       ' ------------------------------------
       o_PerUserInit = New clsPerUserInit()
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Per-user initialisation created OK", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Per-user initialisation created OK")
 
       o_PerUserInit.Install(False)
       ' A failed per-user install only warns the user; loading carries on.
@@ -100,55 +100,55 @@ Friend Module ConnectFunctions
       ' ProgressForm
       ' ------------
       o_frmProgress = New frmProgress()
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Progress form created OK", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Progress form created OK")
 
       ' Overwrite permission form
       ' -------------------------
       o_frmOverwrite = New frmOverwrite
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Overwrite permission form created OK", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Overwrite permission form created OK")
 
       ' Compatibility warning form
       ' --------------------------
       o_frmCompatibility = New frmCompatibility
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Compatibility warning form created OK", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Compatibility warning form created OK")
 
       ' Date Picker form
       ' ----------------
       o_frmDatePicker = New frmDatePicker
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Date Picker form created OK", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Date Picker form created OK")
 
       ' Create the add-in's Ribbon tab
       ' ------------------------------
       p_CreateTabGroup()
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Tab group created OK", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Tab group created OK")
 
       ' Create the Hot-List task pane control
       ' -------------------------------------
       o_HotListPane = New clsHotListPane
       o_HotListPane.Activated = True
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Hotlist Task Pane created OK", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Hotlist Task Pane created OK")
 
       ' Establish Active Legends object
       ' -------------------------------
       o_ActiveLegends = New clsActiveLegends
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Active Legends created OK", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Active Legends created OK")
 
 
       ' Initialise event handlers
       ' -------------------------
       p_CreateEvents()
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Events registered", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Events registered")
 
       ' Maps collection creation
       ' -------------------------
       o_Maps = New clsMaps()
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Maps collection created OK", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Maps collection created OK")
 
       ' Load the existing maps information into the Maps collection
       ' -----------------------------------------------------------
       o_Maps.Load()
       ' For example, three open maps give "3 existing maps loaded".
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, f_Format("%1% existing maps loaded", o_Maps.Count.ToString()), False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, f_Format("%1% existing maps loaded", o_Maps.Count.ToString()))
 
     Catch ex As Exception
 
@@ -158,7 +158,7 @@ Friend Module ConnectFunctions
 
     End Try
 
-    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnConnection() ended", False)
+    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnConnection() ended")
 
   End Sub
 
@@ -167,9 +167,9 @@ Friend Module ConnectFunctions
   '
   Friend Sub p_OnAddInsUpdate(ByRef custom As System.Array)
 
-    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnAddInsUpdate() started", False)
+    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnAddInsUpdate() started")
 
-    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnAddInsUpdate() ended", False)
+    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnAddInsUpdate() ended")
 
   End Sub
 
@@ -178,9 +178,9 @@ Friend Module ConnectFunctions
   '
   Friend Sub p_OnStartupComplete(ByRef custom As System.Array)
 
-    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnStartupComplete() started", False)
+    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnStartupComplete() started")
 
-    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnStartupComplete() ended", False)
+    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnStartupComplete() ended")
 
   End Sub
 
@@ -191,18 +191,18 @@ Friend Module ConnectFunctions
 
     ' This has no error handler, so an exception in any release step stops the rest of the
     ' teardown.
-    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Started", False)
+    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Started")
 
     ' Cancel all MindManager events
     ' -----------------------------
     p_DestroyEvents()
-    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Events destroyed", False)
+    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Events destroyed")
 
 
     ' Destroy the add-in's Ribbon tab
     ' -------------------------------
     p_DestroyHostTab()
-    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): PowerMarkers group in MM tab destroyed", False)
+    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): PowerMarkers group in MM tab destroyed")
 
     ' Each release checks for Nothing, since a failed connection or a window never shown can leave
     ' the object unset.
@@ -210,7 +210,7 @@ Friend Module ConnectFunctions
 
       o_frmSplash.Dispose()
       o_frmSplash = Nothing
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Splash form destroyed", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Splash form destroyed")
 
     End If
 
@@ -218,7 +218,7 @@ Friend Module ConnectFunctions
 
       o_frmProgress.Dispose()
       o_frmProgress = Nothing
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Progress form destroyed", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Progress form destroyed")
 
     End If
 
@@ -228,7 +228,7 @@ Friend Module ConnectFunctions
       o_frmOverwrite.Destroy()
       o_frmOverwrite.Dispose()
       o_frmOverwrite = Nothing
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Overwrite permissions form destroyed", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Overwrite permissions form destroyed")
 
     End If
 
@@ -236,7 +236,7 @@ Friend Module ConnectFunctions
 
       o_frmCompatibility.Dispose()
       o_frmCompatibility = Nothing
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Compatibility warning form destroyed", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Compatibility warning form destroyed")
 
     End If
 
@@ -247,7 +247,7 @@ Friend Module ConnectFunctions
         o_frmDatePicker.Dispose()
       End If
       o_frmDatePicker = Nothing
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Date picker form destroyed", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Date picker form destroyed")
 
     End If
 
@@ -255,7 +255,7 @@ Friend Module ConnectFunctions
 
       o_ActiveLegends.Destroy()
       o_ActiveLegends = Nothing
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Active Legends destroyed", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Active Legends destroyed")
 
     End If
 
@@ -264,7 +264,7 @@ Friend Module ConnectFunctions
 
       o_PerUserInit.Destroy()
       o_PerUserInit = Nothing
-      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Per-user initialisation control destroyed", False)
+      p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnDisconnection(): Per-user initialisation control destroyed")
 
     End If
 
@@ -322,9 +322,9 @@ Friend Module ConnectFunctions
   '
   Friend Sub p_OnBeginShutdown(ByRef custom As System.Array)
 
-    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnBeginShutdown() started", False)
+    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnBeginShutdown() started")
 
-    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnBeginShutdown() ended", False)
+    p_Trace(clsTracePane.enumTraceLevel.trl_Debug, "Connect.OnBeginShutdown() ended")
 
   End Sub
 

@@ -334,7 +334,7 @@ Module Events
 
         Try
             If f_WatchFlag(clsTracePane.enumWatchFlags.twf_Events) Then
-                p_Trace(clsTracePane.enumTraceLevel.trl_Events, NameOf(p_EventDocActivated_Fire) & "()", False)
+                p_Trace(clsTracePane.enumTraceLevel.trl_Events, NameOf(p_EventDocActivated_Fire) & "()")
             End If
 
             Dim m_Document As Document = f_ObjectToDocument(pSource)
@@ -350,7 +350,7 @@ Module Events
                 m_Document = Nothing
             End If
         Catch Ex As System.Exception
-            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(Ex, NameOf(p_EventDocActivated_Fire) & "(Catch) = "), False)
+            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(Ex, NameOf(p_EventDocActivated_Fire) & "(Catch) = "))
         End Try
 
     End Sub
@@ -369,7 +369,7 @@ Module Events
                 p_ActivateDocument(m_Document)
                 p_ReleaseEventHandler()
             Catch ex As Exception
-                p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(p_HandleDocumentActivation) & "(Catch) = "), False)
+                p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(p_HandleDocumentActivation) & "(Catch) = "))
                 p_ReleaseEventHandler(enumActiveEventHandlers.aeh_DocActivated)
             End Try
         End If
@@ -435,7 +435,7 @@ Module Events
                     o_ExtDocQueue.Remove(m_Document)
                     Exit For
                 Else
-                    p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, NameOf(p_LoadExternalDocuments) & "(): document out of scope, cancelling wait", False)
+                    p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, NameOf(p_LoadExternalDocuments) & "(): document out of scope, cancelling wait")
                     o_ExtDocQueue.Remove(m_Document)
                     Exit For
                 End If
@@ -456,7 +456,7 @@ Module Events
 
         Try
             If f_WatchFlag(clsTracePane.enumWatchFlags.twf_Events) Then
-                p_Trace(clsTracePane.enumTraceLevel.trl_Events, NameOf(p_EventDocClosing_Fire) & "()", False)
+                p_Trace(clsTracePane.enumTraceLevel.trl_Events, NameOf(p_EventDocClosing_Fire) & "()")
             End If
 
             i_DocCount = m_MindManager.Documents(False).Count
@@ -480,7 +480,7 @@ Module Events
 
             End If
         Catch Ex As System.Exception
-            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(Ex, NameOf(p_EventDocClosing_Fire) & "(Catch) = "), False)
+            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(Ex, NameOf(p_EventDocClosing_Fire) & "(Catch) = "))
             p_ReleaseEventHandler(enumActiveEventHandlers.aeh_DocClosing)
         End Try
 
@@ -530,10 +530,10 @@ Module Events
 
                 p_ReleaseEventHandler()
             Else
-                p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, "p_EventIdle_Fire() blocked by " & f_GetEventHandlerAsString, False)      'issue - flat out blocking
+                p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, "p_EventIdle_Fire() blocked by " & f_GetEventHandlerAsString)      'issue - flat out blocking
             End If
         Catch ex As System.Exception
-            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(m_EventIdle_Fire) & "(Catch) = "), False)
+            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(m_EventIdle_Fire) & "(Catch) = "))
             p_ReleaseEventHandler(enumActiveEventHandlers.aeh_Idle)
         End Try
 
@@ -701,7 +701,7 @@ Module Events
 
         Try
             If f_WatchFlag(clsTracePane.enumWatchFlags.twf_Events) Then
-                p_Trace(clsTracePane.enumTraceLevel.trl_Events, NameOf(m_EventObjectAdded_Fire) & "() for " + pSource.GetType.ToString, False)
+                p_Trace(clsTracePane.enumTraceLevel.trl_Events, NameOf(m_EventObjectAdded_Fire) & "() for " + pSource.GetType.ToString)
             End If
 
             If time = mmEventTime.mmEventTimeAfter Then
@@ -769,12 +769,12 @@ Module Events
                         p_ReleaseEventHandler()
 
                     Else
-                        p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, NameOf(m_EventObjectAdded_Fire) & "() blocked by " & f_GetEventHandlerAsString, False)
+                        p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, NameOf(m_EventObjectAdded_Fire) & "() blocked by " & f_GetEventHandlerAsString)
                     End If
                 End If
             End If
         Catch ex As System.Exception
-            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(m_EventObjectAdded_Fire) & "(Catch) = "), False)
+            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(m_EventObjectAdded_Fire) & "(Catch) = "))
             p_ReleaseEventHandler(enumActiveEventHandlers.aeh_ObjectAdded)
         End Try
 
@@ -787,7 +787,7 @@ Module Events
 
         Try
             If f_WatchFlag(clsTracePane.enumWatchFlags.twf_Events) Then
-                p_Trace(clsTracePane.enumTraceLevel.trl_Events, NameOf(m_EventObjectDeleted_Fire) & "() for " + pSource.GetType.ToString, False)
+                p_Trace(clsTracePane.enumTraceLevel.trl_Events, NameOf(m_EventObjectDeleted_Fire) & "() for " + pSource.GetType.ToString)
             End If
 
             ' Only the before time is handled. The before-modified event is switched off here even
@@ -819,17 +819,17 @@ Module Events
                                 m_Topic = Nothing
                         End Select
                         If f_WatchFlag(clsTracePane.enumWatchFlags.twf_Events) Then
-                            p_Trace(clsTracePane.enumTraceLevel.trl_Events, f_Format(NameOf(m_EventObjectDeleted_Fire) & "() for %1%", m_DocumentObject.Type.ToString), False)
+                            p_Trace(clsTracePane.enumTraceLevel.trl_Events, f_Format(NameOf(m_EventObjectDeleted_Fire) & "() for %1%", m_DocumentObject.Type.ToString))
                         End If
                         m_DocumentObject = Nothing
                     End If
                     p_ReleaseEventHandler()
                 Else
-                    p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, NameOf(m_EventObjectDeleted_Fire) & "() blocked by " & f_GetEventHandlerAsString, False)
+                    p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, NameOf(m_EventObjectDeleted_Fire) & "() blocked by " & f_GetEventHandlerAsString)
                 End If
             End If
         Catch ex As Exception
-            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(m_EventObjectDeleted_Fire) & "(Catch) = "), False)
+            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(m_EventObjectDeleted_Fire) & "(Catch) = "))
             p_ReleaseEventHandler(enumActiveEventHandlers.aeh_ObjectDeleted)
         End Try
 
@@ -855,7 +855,7 @@ Module Events
 
         Try
             If f_WatchFlag(clsTracePane.enumWatchFlags.twf_Events) Then
-                p_Trace(clsTracePane.enumTraceLevel.trl_Events, "Raw " & NameOf(m_EventBeforeObjectModified_Fire) & "(" & s_Id & ") for " & pSource.GetType.ToString, False)
+                p_Trace(clsTracePane.enumTraceLevel.trl_Events, "Raw " & NameOf(m_EventBeforeObjectModified_Fire) & "(" & s_Id & ") for " & pSource.GetType.ToString)
             End If
 
             If m_DocumentObject IsNot Nothing Then
@@ -902,12 +902,12 @@ Module Events
                         Loop
                         p_ReleaseEventHandler()
                     Else
-                        p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, "Blocked " & NameOf(m_EventBeforeObjectModified_Fire) & "(" & s_Id & ") by " & f_GetEventHandlerAsString, False)
+                        p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, "Blocked " & NameOf(m_EventBeforeObjectModified_Fire) & "(" & s_Id & ") by " & f_GetEventHandlerAsString)
                     End If
                 End If
             End If
         Catch ex As Exception
-            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, "m_EventBeforeObjectModified_Fire" & "(" & s_Id & ") Catch = "), False)
+            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, "m_EventBeforeObjectModified_Fire" & "(" & s_Id & ") Catch = "))
             p_ReleaseEventHandler(enumActiveEventHandlers.aeh_BeforeObjectModified)
         End Try
 
@@ -936,7 +936,7 @@ Module Events
 
         Try
             If b_WatchFlag Then
-                p_Trace(clsTracePane.enumTraceLevel.trl_Events, "Raw " & NameOf(m_EventAfterObjectModified_Fire) & "() for " & pSource.GetType.ToString, False)
+                p_Trace(clsTracePane.enumTraceLevel.trl_Events, "Raw " & NameOf(m_EventAfterObjectModified_Fire) & "() for " & pSource.GetType.ToString)
             End If
 
             If m_DocumentObject IsNot Nothing Then
@@ -983,7 +983,7 @@ Module Events
                     Do While i_TopicCount >= 0
                         'Topic change confirmed so fire the TopicChanged event for all open TopicMaps
                         If b_WatchFlag Then
-                            p_Trace(clsTracePane.enumTraceLevel.trl_Events, "Topic " & NameOf(m_EventAfterObjectModified_Fire) & "(Time=" & time.ToString & ") for topic " & f_Quote(f_CleanTopicText(m_Topics(i_TopicCount).Text), ""), False)
+                            p_Trace(clsTracePane.enumTraceLevel.trl_Events, "Topic " & NameOf(m_EventAfterObjectModified_Fire) & "(Time=" & time.ToString & ") for topic " & f_Quote(f_CleanTopicText(m_Topics(i_TopicCount).Text)))
                         End If
 
                         If o_Maps.ContainsDocument(m_Topics(i_TopicCount).Document) Then
@@ -995,11 +995,11 @@ Module Events
 
                     p_ReleaseEventHandler()
                 Else
-                    p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, "Blocked " & NameOf(m_EventAfterObjectModified_Fire) & "() by " & f_GetEventHandlerAsString, False)
+                    p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, "Blocked " & NameOf(m_EventAfterObjectModified_Fire) & "() by " & f_GetEventHandlerAsString)
                 End If
             End If
         Catch ex As Exception
-            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(m_EventAfterObjectModified_Fire) & "() Catch = "), False)
+            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(m_EventAfterObjectModified_Fire) & "() Catch = "))
             p_ReleaseEventHandler(enumActiveEventHandlers.aeh_AfterObjectModified)
         End Try
 
@@ -1027,7 +1027,7 @@ Module Events
 
         Try
             If b_WatchFlag Then
-                p_Trace(clsTracePane.enumTraceLevel.trl_Events, NameOf(m_EventSelectionChanged_Fire) & "() on " & pSource.GetType.ToString, False)
+                p_Trace(clsTracePane.enumTraceLevel.trl_Events, NameOf(m_EventSelectionChanged_Fire) & "() on " & pSource.GetType.ToString)
             End If
 
             If (m_Document IsNot Nothing) AndAlso o_Maps.ContainsDocument(m_Document) Then
@@ -1037,7 +1037,7 @@ Module Events
                 'MOVED THE REST OF THE CONTROLS TO THE EventIdle CONTROL
             End If
         Catch ex As Exception
-            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(m_EventSelectionChanged_Fire) & "(Catch) = "), False)
+            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, f_GetExceptionText(ex, NameOf(m_EventSelectionChanged_Fire) & "(Catch) = "))
         End Try
 
         m_Document = Nothing

@@ -446,18 +446,18 @@ Friend Module Utilities
         Dim m_RegKey As RegistryKey = Nothing
 
         'Report what version of .Net THIS program was compiled for, and what version is actually running
-        p_Trace(e_TraceLevel, "Microsoft .Net Framework v%v% requested by manifest".Replace("%v%", GetExecutingAssembly.ImageRuntimeVersion), False)
+        p_Trace(e_TraceLevel, "Microsoft .Net Framework v%v% requested by manifest".Replace("%v%", GetExecutingAssembly.ImageRuntimeVersion))
         ' The detectors share m_RegKey by reference, and each one assigns it. The key each one
         ' leaves is closed before the next, and the last one below.
-        p_Trace(e_TraceLevel, f_DetectDotNet10(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"), False)
+        p_Trace(e_TraceLevel, f_DetectDotNet10(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"))
         If m_RegKey IsNot Nothing Then m_RegKey.Close()
-        p_Trace(e_TraceLevel, f_DetectDotNet11(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"), False)
+        p_Trace(e_TraceLevel, f_DetectDotNet11(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"))
         If m_RegKey IsNot Nothing Then m_RegKey.Close()
-        p_Trace(e_TraceLevel, f_DetectDotNet20(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"), False)
+        p_Trace(e_TraceLevel, f_DetectDotNet20(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"))
         If m_RegKey IsNot Nothing Then m_RegKey.Close()
-        p_Trace(e_TraceLevel, f_DetectDotNet30(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"), False)
+        p_Trace(e_TraceLevel, f_DetectDotNet30(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"))
         If m_RegKey IsNot Nothing Then m_RegKey.Close()
-        p_Trace(e_TraceLevel, f_DetectDotNet35(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"), False)
+        p_Trace(e_TraceLevel, f_DetectDotNet35(m_RegKey, "Microsoft .Net Framework v%v% installed", "Microsoft .Net Framework v%v% not found"))
 
         If Not m_RegKey Is Nothing Then
             m_RegKey.Close()
@@ -466,7 +466,7 @@ Friend Module Utilities
 
         ' GetSystemVersion reports the runtime actually loaded, which can differ from the
         ' manifest line above.
-        p_Trace(e_TraceLevel, "Microsoft .Net Framework v%v% is running".Replace("%v%", System.Runtime.InteropServices.RuntimeEnvironment.GetSystemVersion), False)
+        p_Trace(e_TraceLevel, "Microsoft .Net Framework v%v% is running".Replace("%v%", System.Runtime.InteropServices.RuntimeEnvironment.GetSystemVersion))
     End Sub 'p_DotNetReport
 
     Private Function f_DetectDotNet10(ByRef o_RegKey As Microsoft.Win32.RegistryKey, ByVal s_Found As String, ByVal s_NotFound As String) As String

@@ -171,7 +171,7 @@ Friend Class clsDefconBehaviours
         If b_Extended Then
             For i_Entry = 0 To i__Count - 1
                 With o__Entries(i_Entry)
-                    s_Result &= f_Format("%n%%1%  %2% %3% = %4%", s_Prefix, .e__Type.ToString, f_Quote(.s__Name, ""), .e__Behaviour.ToString)
+                    s_Result &= f_Format("%n%%1%  %2% %3% = %4%", s_Prefix, .e__Type.ToString, f_Quote(.s__Name), .e__Behaviour.ToString)
                 End With
             Next
         End If

@@ -180,7 +180,7 @@ Friend Class clsDocumentPile
             ' Reading Name from a document that is no longer available can throw, so each entry is
             ' guarded and the dump carries on.
             Try
-                s_Line += vbNewLine & Commons.f_Quote(Utilities.f_CleanTopicText(m_Documents(i_Ptr).Name), "")
+                s_Line += vbNewLine & Commons.f_Quote(Utilities.f_CleanTopicText(m_Documents(i_Ptr).Name))
             Catch ex As Exception
                 '---  Document is out of scope
                 s_Line += vbNewLine & "Document out of scope"
@@ -189,7 +189,7 @@ Friend Class clsDocumentPile
 
         '---  Done
         s_Line += vbNewLine & "------------------------"
-        Utilities.p_Trace(clsTracePane.enumTraceLevel.trl_Debug, s_Line, False)
+        Utilities.p_Trace(clsTracePane.enumTraceLevel.trl_Debug, s_Line)
 
     End Sub
 #End Region

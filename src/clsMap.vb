@@ -854,7 +854,7 @@ Friend Class clsMap
                                                 Me.o__ManagedMarkerSet(i_GroupIndex).Name, _
                                                 f_BehaviourToString(e_Behaviour))
 
-          p_Trace(clsTracePane.enumTraceLevel.trl_Normal, s_Message, False)
+          p_Trace(clsTracePane.enumTraceLevel.trl_Normal, s_Message)
           Exit For
         End If
       End If
@@ -1087,7 +1087,7 @@ Friend Class clsMap
             ' returns a value of Finished or Aborted.
             e_Response = Me.o__ManagedMarkerSet.UpdateMarkers(clsMapMarkerSet.enumStepwiseControl.swc_Continue, False, Nothing)
             If f_WatchFlag(clsTracePane.enumWatchFlags.twf_MapUpdates) Then
-              p_Trace(clsTracePane.enumTraceLevel.trl_Debug, f_Format("clsMap{%1%}.RunUpdate() Progress=%2%", Me.m__Document.Name, e_Response.ToString), False)
+              p_Trace(clsTracePane.enumTraceLevel.trl_Debug, f_Format("clsMap{%1%}.RunUpdate() Progress=%2%", Me.m__Document.Name, e_Response.ToString))
             End If
 
             Select Case e_Response
@@ -2271,16 +2271,16 @@ Friend Class clsMap
     If s_NodeType = T_GroupNodeTag Then
       ' The tooltip includes the child count, so it is refreshed whenever children are added or
       ' removed.
-      s_ToolTip = f_GetMessage(291, f_Wrap(o_Node.Text, 40), o_Node.Nodes.Count.ToString)
+      s_ToolTip = f_GetMessage(291, f_Wrap(o_Node.Text), o_Node.Nodes.Count.ToString)
     ElseIf s_NodeType = T_MarkerNodeTag Then
       If Me.b__TreeViewEditing Then
         s_ToolTip = f_GetMessage(294)
       Else
         ' In editing mode, marker nodes show the toggle hint instead of the count.
-        s_ToolTip = f_GetMessage(292, f_Wrap(o_Node.Parent.Text, 40), f_Indent(f_Wrap(o_Node.Text, 40)), f_Indent(o_Node.Nodes.Count.ToString))
+        s_ToolTip = f_GetMessage(292, f_Wrap(o_Node.Parent.Text), f_Indent(f_Wrap(o_Node.Text)), f_Indent(o_Node.Nodes.Count.ToString))
       End If
     ElseIf s_NodeType = T_TopicNodeTag Then
-      s_ToolTip = f_GetMessage(293, f_Wrap(o_Node.Parent.Text, 40), f_Indent(f_Wrap(o_Node.Text, 40)))
+      s_ToolTip = f_GetMessage(293, f_Wrap(o_Node.Parent.Text), f_Indent(f_Wrap(o_Node.Text)))
     End If
     ' If we don't do this, the tooltip remains open above the treeview
     '  even if the hotlistpane loses focus.

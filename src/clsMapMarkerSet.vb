@@ -1204,7 +1204,7 @@ Friend Class clsMapMarkerSet
                     If b_Skip Then
                         If i_Legend < 0 Then
                             ' Check whether the legend text starts with #
-                            i_Legend = IIf(o_Topic.Text(True, enumAutoMarkerKeyword.amk_Undefined, "").StartsWith("#"), 1, 0)
+                            i_Legend = IIf(o_Topic.Text(True).StartsWith("#"), 1, 0)
                         End If
                         b_Skip = (i_Legend = 0)
                     End If
@@ -1521,7 +1521,7 @@ Friend Class clsMapMarkerSet
                             If o__Groups(i_Group1).Marker(i_Marker1).Signature(True) = o__Groups(i_Group2).Marker(i_Marker2).Signature(True) Then
                                 b_Bad = True
                                 s_Result &= f_Format("%n%Duplicate marker signature %1% at G%2%/M%3% and G%4%/M%5%", _
-                                                     f_Quote(o__Groups(i_Group1).Marker(i_Marker1).Signature(True), ""), _
+                                                     f_Quote(o__Groups(i_Group1).Marker(i_Marker1).Signature(True)), _
                                                      i_Group1.ToString(), i_Marker1.ToString(), i_Group2.ToString(), i_Marker2.ToString())
                             End If
                         End If
@@ -1556,7 +1556,7 @@ Friend Class clsMapMarkerSet
                 s_Result &= f_Format("%n%%n%%1%", o__Groups(i_Group).Dump(s_Prefix & "G" & i_Group.ToString(), b_Extended))
             Next i_Group
         End If
-        Dump = f_Format(s_Output, s_Prefix, f_Quote(o__Map.Document.Name, ""), f_Quote(i__Groups.ToString(), ""), s_Result)
+        Dump = f_Format(s_Output, s_Prefix, f_Quote(o__Map.Document.Name), f_Quote(i__Groups.ToString()), s_Result)
     End Function
 
     ''' <summary>

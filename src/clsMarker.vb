@@ -466,7 +466,7 @@ Friend Class clsMarker
             End Select
 
         Catch ex As Exception
-            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, "Error while setting marker " & f_Quote(s__Label, "") & ": " & ex.Message, False)
+            p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, "Error while setting marker " & f_Quote(s__Label) & ": " & ex.Message)
         End Try
         If b_SuspendEvents Then p_RestoreTopicEvents(b_EventsState)
 

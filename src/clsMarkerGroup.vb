@@ -533,7 +533,7 @@ Friend Class clsMarkerGroup
             ElseIf o_Current(i__Index).Count = 1 Then
                 i_MarkerIndex = o_Current(i__Index)(0)
             Else
-                Call p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, "Mutex group with more than one marker in it detected", False)
+                Call p_Trace(clsTracePane.enumTraceLevel.trl_ERROR, "Mutex group with more than one marker in it detected")
             End If
         End If
         If b_Result Then

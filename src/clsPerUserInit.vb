@@ -980,7 +980,7 @@ Friend Class clsPerUserInit
     '--------------------------------------------------------------------------
     '  Log a line in the initialisation log/trace pane
     '--------------------------------------------------------------------------
-    p_Trace(e_TraceLevel, f_Format("PUI: %1%", s_Line), False)
+    p_Trace(e_TraceLevel, f_Format("PUI: %1%", s_Line))
     '
     sb_InitialisationLog.Append(f_Format("%1%: %2%%n%", _
                      e_TraceLevel.ToString, s_Line))

@@ -270,7 +270,7 @@ Friend Class clsSetData
         If m__Topic Is Nothing Then
             s_Attr1 = "Nothing"
         Else
-            s_Attr1 = Commons.f_Quote(m__Topic.Text, "")
+            s_Attr1 = Commons.f_Quote(m__Topic.Text)
         End If
 
         ' Only reports whether SubLists is set, not what it contains.

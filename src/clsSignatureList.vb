@@ -355,11 +355,11 @@ Friend Class clsSignatureList
             Next i_Ptr
         Else
             ' Without extended output, shows the stored attribute string as last read or written.
-            s_Lead = Commons.f_Quote(s__TopicSig, "")
+            s_Lead = Commons.f_Quote(s__TopicSig)
         End If
 
         '---  Done
-        Return Commons.f_Format(s_Format1, s_Prefix, Commons.f_Quote(If(m__Topic Is Nothing, "", Utilities.f_CleanTopicText(m__Topic.Text)), ""), i__Count.ToString, s_Lead)
+        Return Commons.f_Format(s_Format1, s_Prefix, Commons.f_Quote(If(m__Topic Is Nothing, "", Utilities.f_CleanTopicText(m__Topic.Text))), i__Count.ToString, s_Lead)
 
     End Function
 #End Region

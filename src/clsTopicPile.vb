@@ -177,13 +177,13 @@ Friend Class clsTopicPile
         For i_Ptr = 0 To i__Alloc - 1
             ' Empty gaps left by Remove are skipped.
             If m__Topics(i_Ptr) IsNot Nothing Then
-                s_Line += vbNewLine & Commons.f_Quote(Utilities.f_CleanTopicText(m__Topics(i_Ptr).Text), "")
+                s_Line += vbNewLine & Commons.f_Quote(Utilities.f_CleanTopicText(m__Topics(i_Ptr).Text))
             End If
         Next i_Ptr
 
         '---  Done
         s_Line += vbNewLine & "------------------------"
-        Utilities.p_Trace(clsTracePane.enumTraceLevel.trl_Debug, s_Line, False)
+        Utilities.p_Trace(clsTracePane.enumTraceLevel.trl_Debug, s_Line)
 
     End Sub
 

@@ -1340,7 +1340,7 @@ Friend Class clsTopicWrapper
 		' Reading every property fills all their caches, so after a dump only the strip modes of
 		' Text and PriorityIsRW still reach the topic. Text is read with amk_Undefined, so the
 		' dump never alters the topic.
-		Dim s_Result As String = Commons.f_Format("Topic Wrapper dump for topic <%1%>%n%", Text(True, AutoMarkers.enumAutoMarkerKeyword.amk_Undefined, ""))
+		Dim s_Result As String = Commons.f_Format("Topic Wrapper dump for topic <%1%>%n%", Text(True))
 		s_Result &= Commons.f_Format("clsTopicWrapper.Categories = <%1%>%n%", Categories.ToString)
 		s_Result &= Commons.f_Format("clsTopicWrapper.DueDate = <%1%>%n%", DueDate.ToString)
 		s_Result &= Commons.f_Format("clsTopicWrapper.DueDateIsRW = <%1%>%n%", DueDateIsRW.ToString)
@@ -1427,7 +1427,7 @@ Friend Class clsTopicWrapper
 		s_Result &= Commons.f_Format("clsTopicWrapper.StartDateIsRW = <%1%>%n%", StartDateIsRW.ToString)
 		s_Result &= Commons.f_Format("clsTopicWrapper.TaskFinishNotHidden = <%1%>%n%", TaskFinishNotHidden.ToString)
 		s_Result &= Commons.f_Format("clsTopicWrapper.TaskResources = <%1%>%n%", TaskResources.ToString)
-		s_Result &= Commons.f_Format("clsTopicWrapper.Text = <%1%>%n%", Text(True, AutoMarkers.enumAutoMarkerKeyword.amk_Undefined, "").ToString)
+		s_Result &= Commons.f_Format("clsTopicWrapper.Text = <%1%>%n%", Text(True).ToString)
 		s_Result &= Commons.f_Format("clsTopicWrapper.TextColorValue = <%1%>%n%", TextColorValue.ToString)
 		s_Result &= Commons.f_Format("clsTopicWrapper.TopicLabel = <%1%>%n%", TopicLabel.ToString)
 		Return s_Result

@@ -155,7 +155,7 @@ Friend Class clsTracePane
       If e__TraceLevel <> Value Then
         ' The change is logged before the new level is stored, and it bypasses the level filter.
         f_AddLine(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(263, _
-          Commons.f_CleanEnumName(Value.ToString, False)), False)
+          Commons.f_CleanEnumName(Value.ToString)), False)
         e__TraceLevel = Value
         If o__TracePage IsNot Nothing Then
           o__TracePage.TxtCommand.Enabled = (e__TraceLevel >= enumTraceLevel.trl_Debug)
@@ -257,7 +257,7 @@ Friend Class clsTracePane
     f_RenderMsg = ""
     Try
       f_RenderMsg = Utilities.f_GetMessage(269, s_Stamp, _
-                                           Commons.f_CleanEnumName(e_Level.ToString, False), _
+                                           Commons.f_CleanEnumName(e_Level.ToString), _
                                            s_Msg)
       ' Shows the total number of occurrences, i_Repeat + 1. For example, i_Repeat = 2 is shown as
       ' 3.
@@ -274,7 +274,7 @@ Friend Class clsTracePane
     ' If no text is given, the user is asked. A cancelled input box ends here, and an empty answer
     ' traces nothing.
     If s_Text.Length = 0 Then If Not Utilities.f_InputBox("Marker text", s_Text) Then Exit Sub
-    If s_Text.Length > 0 Then Utilities.p_Trace(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(262, s_Text.Trim), False)
+    If s_Text.Length > 0 Then Utilities.p_Trace(enumTraceLevel.trl_Normal, Utilities.f_GetMessage(262, s_Text.Trim))
   End Sub
 
   Friend Property WatchFlag(ByVal e_Flag As enumWatchFlags) As Boolean
@@ -293,7 +293,7 @@ Friend Class clsTracePane
       If (i >= 0) And (i < i__WatchFlags) Then
         ' A change is logged only when the value differs, but the value is always stored.
         If b_Value <> b__WatchFlags(i) Then
-          Utilities.p_Trace(enumTraceLevel.trl_Debug, "Watch flag " & Commons.f_CleanEnumName(e_Flag.ToString, False) & " changed to " & b_Value.ToString, False)
+          Utilities.p_Trace(enumTraceLevel.trl_Debug, "Watch flag " & Commons.f_CleanEnumName(e_Flag.ToString) & " changed to " & b_Value.ToString)
         End If
         b__WatchFlags(i) = b_Value
       End If
@@ -321,7 +321,7 @@ Friend Class clsTracePane
     ' following identical message then starts a new line instead of folding into it.
     p_MergeLastMsg()
     Clipboard.SetData(DataFormats.Text, sb__TraceText.ToString)
-    If Not b_Silent Then Utilities.f_MessageBox(Utilities.f_GetMessage(264), MsgBoxStyle.Information)
+    If Not b_Silent Then Utilities.f_MessageBox(Utilities.f_GetMessage(264))
   End Sub
 
   Friend Sub Report(ByVal e_TraceLevel As enumTraceLevel, _
@@ -335,7 +335,7 @@ Friend Class clsTracePane
     ' A typed command is resolved in order: the help word, then a number, then an enum name.
     If e_Report = enumTraceReports.trr_Undefined And s_Report.Length > 0 Then
       'find what to report
-      If s_Report.Trim.ToUpper = Commons.f_CleanEnumName(enumTraceReports.trr_Help.ToString, False).ToUpper Then
+      If s_Report.Trim.ToUpper = Commons.f_CleanEnumName(enumTraceReports.trr_Help.ToString).ToUpper Then
         e_Report = enumTraceReports.trr_Help
       Else
         'by index
@@ -369,24 +369,24 @@ Friend Class clsTracePane
         ' trr_Undefined (0) is left out. Numbers are padded to three digits, so 1 is listed as
         ' 001.
         For Each i In [Enum].GetValues(GetType(enumTraceReports))
-          If i <> 0 Then Commons.p_AppendLine(s, Format(i, "000") & " = " & Commons.f_CleanEnumName([Enum].GetName(GetType(enumTraceReports), i), False))
+          If i <> 0 Then Commons.p_AppendLine(s, Format(i, "000") & " = " & Commons.f_CleanEnumName([Enum].GetName(GetType(enumTraceReports), i)))
         Next
-        Utilities.p_Trace(e_TraceLevel, Commons.f_Indent(s), False)
+        Utilities.p_Trace(e_TraceLevel, Commons.f_Indent(s))
 
       Case enumTraceReports.trr_Mark
         p_Mark()
 
       Case enumTraceReports.trr_ReportRegistry
-        Utilities.p_Trace(e_TraceLevel, f_ReportRegistry, False)
+        Utilities.p_Trace(e_TraceLevel, f_ReportRegistry)
 
       Case enumTraceReports.trr_ReportWatchFlags
         s = "Watch flags report"
         ' This relies on the flags being numbered from 0 with no gaps.
         For i = 0 To i__WatchFlags - 1
           e = CType(i, enumWatchFlags)
-          s = Commons.f_Append(s, vbCrLf, Commons.f_CleanEnumName(e.ToString, False) & " = " & WatchFlag(e).ToString)
+          s = Commons.f_Append(s, vbCrLf, Commons.f_CleanEnumName(e.ToString) & " = " & WatchFlag(e).ToString)
         Next
-        Utilities.p_Trace(e_TraceLevel, s, False)
+        Utilities.p_Trace(e_TraceLevel, s)
 
       Case enumTraceReports.trr_ReportDotNet
         Utilities.p_DotNetReport(e_TraceLevel)
@@ -397,46 +397,46 @@ Friend Class clsTracePane
         WatchFlag(enumWatchFlags.twf_MapUpdates) = Not WatchFlag(enumWatchFlags.twf_MapUpdates)
 
       Case enumTraceReports.trr_ReportMaps
-        Utilities.p_Trace(e_TraceLevel, o_Maps.Dump("", True), False)
+        Utilities.p_Trace(e_TraceLevel, o_Maps.Dump("", True))
 
       Case enumTraceReports.trr_ReportMapMarkerSet
         If o_Maps.HasValidMap Then
           ' Outside ActiveMode, the marker set is loaded before it is dumped.
           If Not o_Maps.ActiveMode Then o_Maps.ActiveMap.ManagedMarkerSet.LoadSettingsAndMarkers(True, True)
-          Utilities.p_Trace(e_TraceLevel, Commons.f_Format("%n%%1%%n%%2%%n%%1%", "------------------------", o_Maps.ActiveMap.ManagedMarkerSet.Dump("", True)), False)
-          Utilities.p_Trace(e_TraceLevel, o_Maps.ActiveMap.ManagedMarkerSet.Check, False)
+          Utilities.p_Trace(e_TraceLevel, Commons.f_Format("%n%%1%%n%%2%%n%%1%", "------------------------", o_Maps.ActiveMap.ManagedMarkerSet.Dump("", True)))
+          Utilities.p_Trace(e_TraceLevel, o_Maps.ActiveMap.ManagedMarkerSet.Check)
         Else
-          Utilities.p_Trace(e_TraceLevel, "No document open", False)
+          Utilities.p_Trace(e_TraceLevel, "No document open")
         End If
 
       Case enumTraceReports.trr_ReportCustomIcons
         If o_Maps.HasValidMap Then
-          Utilities.p_Trace(e_TraceLevel, o_Maps.ActiveMap.CustomIcons.Dump("", True), False)
+          Utilities.p_Trace(e_TraceLevel, o_Maps.ActiveMap.CustomIcons.Dump("", True))
         End If
 
       Case enumTraceReports.trr_ReportHotList
         If o_Maps.HasValidMap Then
-          Utilities.p_Trace(e_TraceLevel, o_Maps.ActiveMap.HotList.Dump("", True), False)
+          Utilities.p_Trace(e_TraceLevel, o_Maps.ActiveMap.HotList.Dump("", True))
         End If
 
       Case enumTraceReports.trr_ReportTreeView
         If o_HotListPane IsNot Nothing Then
-          Utilities.p_Trace(e_TraceLevel, o_HotListPane.Dump("", True), False)
+          Utilities.p_Trace(e_TraceLevel, o_HotListPane.Dump("", True))
         End If
 
       Case enumTraceReports.trr_ReportOptions
         If o_Options IsNot Nothing Then
-          Utilities.p_Trace(e_TraceLevel, o_Options.Dump("Option settings", True), False)
+          Utilities.p_Trace(e_TraceLevel, o_Options.Dump("Option settings", True))
         End If
 
       Case enumTraceReports.trr_ReportLicense
           If o_Options IsNot Nothing Then
-              Utilities.p_Trace(e_TraceLevel, o_Options.License.Dump("License key", True), False)
+              Utilities.p_Trace(e_TraceLevel, o_Options.License.Dump("License key", True))
           End If
 
       Case enumTraceReports.trr_ReportCalendar
           AutoMarkers.p_RefreshCalendar()
-          Utilities.p_Trace(e_TraceLevel, o_Calendar.Dump("Current calendar"), False)
+          Utilities.p_Trace(e_TraceLevel, o_Calendar.Dump("Current calendar"))
 
       Case enumTraceReports.trr_ReportSelectedTopics, enumTraceReports.trr_ReportSelectedTopicsExtended
           If Utilities.f_IsDocumentActive() Then
@@ -446,9 +446,9 @@ Friend Class clsTracePane
                       o_Topic = DirectCast(m_MindManager.ActiveDocument.Selection.Item(i), Topic)
                       With New clsSignatureList(o_Topic)
                           If .Count > 0 Then
-                              Utilities.p_Trace(e_TraceLevel, .Dump("", (e_Report = enumTraceReports.trr_ReportSelectedTopicsExtended)), False)
+                              Utilities.p_Trace(e_TraceLevel, .Dump("", (e_Report = enumTraceReports.trr_ReportSelectedTopicsExtended)))
                           Else
-                              Utilities.p_Trace(e_TraceLevel, Commons.f_Format("Topic %1% is not signed", Commons.f_Quote(Utilities.f_CleanTopicText(o_Topic.Text), "")), False)
+                              Utilities.p_Trace(e_TraceLevel, Commons.f_Format("Topic %1% is not signed", Commons.f_Quote(Utilities.f_CleanTopicText(o_Topic.Text))))
                           End If
                       End With
                   End If
@@ -461,7 +461,7 @@ Friend Class clsTracePane
                   If .Selection.Count > 0 Then
                       If .Selection.PrimaryObject.Type = MmDocumentObjectType.mmDocumentObjectTopic Then
                           With New clsTopicWrapper(.Selection.PrimaryTopic, False)
-                              Utilities.p_Trace(e_TraceLevel, .Dump(), False)
+                              Utilities.p_Trace(e_TraceLevel, .Dump())
                           End With
                       End If
                   End If
@@ -476,7 +476,7 @@ Friend Class clsTracePane
 
       Case enumTraceReports.trr_PerUserReport
           ' Always traced at trl_Debug, whatever e_TraceLevel was passed.
-          If o_PerUserInit IsNot Nothing Then Utilities.p_Trace(enumTraceLevel.trl_Debug, o_PerUserInit.InitialisationLog, False)
+          If o_PerUserInit IsNot Nothing Then Utilities.p_Trace(enumTraceLevel.trl_Debug, o_PerUserInit.InitialisationLog)
 
     End Select
     ' Releases the last topic reference held by the loop.

@@ -81,7 +81,7 @@ Friend Class frmConfig
                 s_Message += Utilities.f_GetMessage(336, Me.o__ImportMarkers.NonImportedMarkers.ToString)
             End If
 
-            Utilities.f_MessageBox(s_Message, MsgBoxStyle.Information)
+            Utilities.f_MessageBox(s_Message)
 
             Me.UseWaitCursor = False
 

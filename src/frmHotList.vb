@@ -161,7 +161,7 @@ Friend Class frmHotList
         ' Reached only from the copy controls, which are visible only for an active map in active
         ' mode.
         Clipboard.SetData(DataFormats.Text, o_Maps.ActiveMap.TreeViewAsString("  "))
-        f_MessageBox(f_GetMessage(290), MsgBoxStyle.Information)
+        f_MessageBox(f_GetMessage(290))
     End Sub
 
 #End Region

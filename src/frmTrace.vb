@@ -23,7 +23,7 @@ Friend Class frmTrace
       .CboLevel.Items.Clear()
       For Each i In [Enum].GetValues(GetType(clsTracePane.enumTraceLevel))
         If i >= 0 Then
-          .CboLevel.Items.Add(Commons.f_CleanEnumName([Enum].GetName(GetType(clsTracePane.enumTraceLevel), i), False))
+          .CboLevel.Items.Add(Commons.f_CleanEnumName([Enum].GetName(GetType(clsTracePane.enumTraceLevel), i)))
         End If
       Next
 
