@@ -466,7 +466,7 @@ Friend Module AutoMarkers
                                             ByRef v_ConditionFields() As structConditionField) _
                                                     As clsMarker.enumAutoMarkerType
 
-        Dim i_FIeldCount As Integer
+        Dim i_FieldCount As Integer
         Dim a_Fields() As String
         Dim s_FieldInput As String = ""
         Dim x_Exception As Exception
@@ -497,7 +497,7 @@ Friend Module AutoMarkers
         ' least N_MaxAutoFields pieces, so reading indexes 0 to 4 never runs past the array.
         ' For example, "task:overdue" becomes "task:overdue::::" and splits into six pieces.
         ' Pieces 2 to 4 are empty strings and the sixth is never read.
-        For i_FIeldCount = 1 To N_MaxAutoFields - 1
+        For i_FieldCount = 1 To N_MaxAutoFields - 1
             s_FieldInput &= T_AutoMarkerSeparator
         Next
 
@@ -509,33 +509,33 @@ Friend Module AutoMarkers
 
         ' Each field is parsed on its own: field 0 is the rule keyword and fields 1 to 4 are
         ' its arguments.
-        For i_FIeldCount = 0 To N_MaxAutoFields - 1
+        For i_FieldCount = 0 To N_MaxAutoFields - 1
 
             ' Trimming before the quote test means spaces outside the quotes do not stop a
             ' field from counting as quoted.
-            s_FieldInput = a_Fields(i_FIeldCount).Trim
+            s_FieldInput = a_Fields(i_FieldCount).Trim
 
             ' Numbers are read only from the argument fields. A numeric first field is just
             ' amk_StringValue, and f_GetAutoMarkerStatus has no branch for that, so such a
             ' rule never matches.
-            If i_FIeldCount > 0 Then
+            If i_FieldCount > 0 Then
                 Try
                     ' The test runs on the raw field with its quotes still on, so "'3'" is not
                     ' numeric. IsNumeric also accepts decimals, and CInt rounds them to the
                     ' nearest integer with halves going to the even side: "2.5" gives 2 and
                     ' "3.5" gives 4.
-                    v_ConditionFields(i_FIeldCount).b_IsInteger = IsNumeric(s_FieldInput)
-                    If v_ConditionFields(i_FIeldCount).b_IsInteger Then
-                        v_ConditionFields(i_FIeldCount).i_Value = CInt(s_FieldInput)
+                    v_ConditionFields(i_FieldCount).b_IsInteger = IsNumeric(s_FieldInput)
+                    If v_ConditionFields(i_FieldCount).b_IsInteger Then
+                        v_ConditionFields(i_FieldCount).i_Value = CInt(s_FieldInput)
                         ' "5" and "-5" both store -5 here.
-                        v_ConditionFields(i_FIeldCount).i_NegativeValue = -1 * Math.Abs(v_ConditionFields(i_FIeldCount).i_Value)
+                        v_ConditionFields(i_FieldCount).i_NegativeValue = -1 * Math.Abs(v_ConditionFields(i_FieldCount).i_Value)
                     End If
 
                 Catch x_Exception
                     ' CInt throws OverflowException for numbers outside the Integer range, and
                     ' Math.Abs throws for -2147483648. Either way the field ends up
                     ' non-numeric, although i_Value may already hold the parsed number.
-                    v_ConditionFields(i_FIeldCount).b_IsInteger = False
+                    v_ConditionFields(i_FieldCount).b_IsInteger = False
                 End Try
             End If
 
@@ -546,28 +546,28 @@ Friend Module AutoMarkers
                 ' Removes one delimiter from each end: "'Red Team'" becomes "Red Team".
                 s_FieldInput = s_FieldInput.Substring(T_AutoDelimiter1.Length, _
                                         s_FieldInput.Length - 2 * T_AutoDelimiter1.Length)
-                v_ConditionFields(i_FIeldCount).b_IsQuoted = True
+                v_ConditionFields(i_FieldCount).b_IsQuoted = True
 
             ElseIf s_FieldInput.Length >= 2 * T_AutoDelimiter2.Length And s_FieldInput.StartsWith(T_AutoDelimiter2) And s_FieldInput.EndsWith(T_AutoDelimiter2) Then
                 s_FieldInput = s_FieldInput.Substring(T_AutoDelimiter2.Length, _
                                         s_FieldInput.Length - 2 * T_AutoDelimiter2.Length)
-                v_ConditionFields(i_FIeldCount).b_IsQuoted = True
+                v_ConditionFields(i_FieldCount).b_IsQuoted = True
 
             Else
                 ' Unquoted values are lowercased so keyword lookup and the case-ignoring
                 ' comparisons see a single case. Quoted values keep the case that was typed,
                 ' for the case-sensitive comparisons in the hyperlink, text and label rules.
                 s_FieldInput = s_FieldInput.ToLower()
-                v_ConditionFields(i_FIeldCount).b_IsQuoted = False
+                v_ConditionFields(i_FieldCount).b_IsQuoted = False
 
             End If
 
-            v_ConditionFields(i_FIeldCount).s_StringValue = s_FieldInput
+            v_ConditionFields(i_FieldCount).s_StringValue = s_FieldInput
             ' Keyword lookup runs on the stripped value whether or not it was quoted, so
             ' quoting a keyword word does not make it plain text. "$text:'bold'" takes the
             ' bold-font branch rather than comparing the topic text with "bold".
-            v_ConditionFields(i_FIeldCount).e_Keyword = AutoMarkers.f_TextToEnum(s_FieldInput)
-            v_ConditionFields(i_FIeldCount).b_ContainsSpaces = s_FieldInput.IndexOf(" ") >= 0
+            v_ConditionFields(i_FieldCount).e_Keyword = AutoMarkers.f_TextToEnum(s_FieldInput)
+            v_ConditionFields(i_FieldCount).b_ContainsSpaces = s_FieldInput.IndexOf(" ") >= 0
 
 
         Next

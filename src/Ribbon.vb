@@ -194,12 +194,12 @@ Module Ribbon
     ''' </summary>
     Friend Sub p_SetCmdImage(ByRef m_Command As Command, ByVal s_Image As String)
         ' v3.0.93 recognize images size
-        If s_Image.StartsWith("32_") = False Then
+        If s_Image.StartsWith(T_LargeImagePrefix) = False Then
             m_Command.ImagePath = f_LocateImages() & s_Image
         Else
             If (s_Image.Length > 0) Then
                 m_Command.LargeImagePath = f_GetImagePath(s_Image)
-                m_Command.ImagePath = f_GetImagePath(s_Image.Replace("32_", "16_"))
+                m_Command.ImagePath = f_GetImagePath(s_Image.Replace(T_LargeImagePrefix, T_SmallImagePrefix))
             End If
         End If
     End Sub
@@ -551,7 +551,7 @@ Module Ribbon
         Dim s_Path As String = ""
 
         ' The .chm check is case-insensitive and uses the configured file name.
-        b_IsCHM = s_File.Trim.EndsWith(".chm", StringComparison.CurrentCultureIgnoreCase)
+        b_IsCHM = s_File.Trim.EndsWith(T_ChmFileExt, StringComparison.CurrentCultureIgnoreCase)
         s_File = s_File.Trim
         If s_File.Length > 0 Then
             ' When the file isn't found, both path and name are cleared so the URL is tried

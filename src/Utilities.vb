@@ -1935,7 +1935,7 @@ Friend Module Utilities
         'No suffix defaults to unmanaged
         Dim e_Behaviour As enumManagedBehaviour = enumManagedBehaviour.mgb_Unmanaged
         ' Any text other than a single suffix character, including "", gives unmanaged.
-        s_Suffix = s_Suffix.Trim.Trim.ToUpper
+        s_Suffix = s_Suffix.Trim.ToUpper
         Select Case s_Suffix
             Case T_SuffixHotListOnly.ToUpper
                 e_Behaviour = enumManagedBehaviour.mgb_HotListOnly
@@ -2040,7 +2040,7 @@ Friend Module Utilities
                         ' Only a trimmed value of "1" reads True. Any other value that is
                         ' present, including "true", reads False rather than the default. A
                         ' missing namespace, a missing attribute or any error gives b_Default.
-                        f_ReadDocSetting = (.Attributes(T_AddInNameSpace).GetAttributeValue(s_Attribute).Trim = 1.ToString)
+                        f_ReadDocSetting = (.Attributes(T_AddInNameSpace).GetAttributeValue(s_Attribute).Trim = "1")
                     End If
                 End If
             End With

@@ -53,7 +53,7 @@ Friend Class clsOptions
         'restore values of persistent options
 
         'Application initialisation
-        s__InitComplete = f_ReadStringOption(T_InitComplete, T_DefInitCompete, "")
+        s__InitComplete = f_ReadStringOption(T_InitComplete, T_DefInitComplete, "")
 
         'behaviour options
         b__ShowSplash = f_ReadBooleanOption(T_ShowSplash, B_DefShowSplash, "")
@@ -118,7 +118,7 @@ Friend Class clsOptions
 
     End Sub
     Private Const T_InitComplete As String = "MM9InitComplete"
-    Private Const T_DefInitCompete As String = ""
+    Private Const T_DefInitComplete As String = ""
     Private Const N_TrialPeriod As Integer = 30
     Private Const N_ExpiryWarningPeriod As Integer = 2
     Private Const N_OutboundProduct As Integer = 203

@@ -332,7 +332,7 @@ Friend Class clsPerUserInit
   ''' The add-in's own folder inside a MindManager library directory. Returns "" when that library
   ''' directory is missing, and callers treat "" as nothing to do.
   ''' </summary>
-  Private Function f_DestLibraySubDir(ByVal e_MmDirectory As _
+  Private Function f_DestLibrarySubDir(ByVal e_MmDirectory As _
                                       MmDirectory, ByVal b_Verbose As Boolean) As String
     '---------------------------------------------------------------------------
     '  Return destination library directory path name
@@ -346,7 +346,7 @@ Friend Class clsPerUserInit
       '
     End If
     '
-    f_DestLibraySubDir = s_SubDirPath
+    f_DestLibrarySubDir = s_SubDirPath
     '
   End Function
   ''' <summary>
@@ -429,7 +429,7 @@ Friend Class clsPerUserInit
     Try
       '
       s_SourceSubDir = f_SourcePackageSubDir(e_MmDirectory)
-      s_DestinationSubDir = f_DestLibraySubDir(e_MmDirectory, False)
+      s_DestinationSubDir = f_DestLibrarySubDir(e_MmDirectory, False)
       '
       If b_Installing Then
         '
@@ -707,7 +707,7 @@ Friend Class clsPerUserInit
     Dim s_SubKeys() As String
     Dim s_DestinationDir As String
     '
-    s_DestinationDir = f_DestLibraySubDir( _
+    s_DestinationDir = f_DestLibrarySubDir( _
                        MmDirectory.mmDirectoryTemplates, True)
     o_TemplateMaps = New FileInfo() {}
     o_TemplateMap = Nothing

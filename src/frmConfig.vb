@@ -655,7 +655,7 @@ Friend Class frmConfig
 
             End With
 
-            'disable mutex checkboxes for system icon groups
+            'disable mutex checkboxes for system groups
             Select Case Me.e__Type
                 ' Groups of these types get a disabled mutex checkbox, which still shows the map's
                 ' value.
